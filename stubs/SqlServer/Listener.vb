@@ -1,0 +1,6 @@
+Namespace SqlServerStandIn
+    Module Listener
+        Sub Main()
+        End Sub
+    End Module
+End Namespace
