@@ -955,6 +955,50 @@ Friend Class cScriptDTSPackages
     ''' Every line of the script passes through here. Each indent level adds TABSIZE spaces, and
     ''' strmTextWriter must be open.
     ''' </summary>
+    ''' <summary>
+    ''' Scripts each package of the selected server kept in the storage that sStorageType names:
+    ''' SQL Server for "DTSPackagesLocal", the repository (msdb) for "DTSPackagesRepository". Each
+    ''' package goes to its own file in gsWorkingFolderRoot\sStorageType\.
+    ''' </summary>
+    Public Sub ScriptServerPkgs(ByVal sStorageType As String, ByVal iLevel As Integer)
+        Dim oApplication As New DTS.Application
+        Dim oPackageInfo As DTS.PackageInfo
+        Dim oPackage As DTS.Package2
+        Dim iFlags As Integer
+
+        Try
+            ArchiveLogEvent(Space(5 * iLevel) & sStorageType)
+            mActivityDetail.WriteActivityLevel(sStorageType)
+            mActivityDetail.WriteActivityDetail("")
+
+            ' 256 asks for a trusted login, as ScriptPkg writes it into the save call.
+            If gbSQLUseTrusted Then iFlags = 1 << 8
+
+            Dim oPackageInfos As Object
+            If sStorageType = "DTSPackagesLocal" Then
+                oPackageInfos = oApplication.GetPackageSQLServer(gsSelectedSQLServer, gsSQLLoginName, gsSQLPassword, iFlags).EnumPackageInfos("", True, "")
+            Else
+                oPackageInfos = oApplication.GetPackageRepository(gsSelectedSQLServer, "msdb", gsSQLLoginName, gsSQLPassword, iFlags).EnumPackageInfos("", True, "")
+            End If
+
+            For Each oPackageInfo In oPackageInfos
+                If gbCancelRequested Then Exit Sub
+                mActivityDetail.WriteActivityDetail(oPackageInfo.Name)
+                oPackage = New DTS.Package2
+                If sStorageType = "DTSPackagesLocal" Then
+                    oPackage.LoadFromSQLServer(gsSelectedSQLServer, gsSQLLoginName, gsSQLPassword, iFlags, "", "", "", oPackageInfo.Name)
+                Else
+                    oPackage.LoadFromRepository(gsSelectedSQLServer, "msdb", gsSQLLoginName, gsSQLPassword, "", "", oPackageInfo.Name, iFlags)
+                End If
+                strmTextWriter = System.IO.File.CreateText(gsWorkingFolderRoot & "\" & sStorageType & "\" & GoodFileName(oPackageInfo.Name) & ".VBS")
+                ScriptPkg(oPackage, sStorageType)
+                oPackage.UnInitialize()
+            Next
+        Catch ex As Exception
+            Log.ArchiveLogEvent("(ScriptServerPkgs) Error scripting " & sStorageType & " packages of server " & gsSelectedSQLServer & vbNewLine & ex.ToString & vbNewLine & ex.StackTrace)
+        End Try
+    End Sub
+
     Public Sub Scriptout(ByRef sText As String, Optional ByRef nIndent As Short = 0)
         'add indent
         Dim nLeftLen As Short
