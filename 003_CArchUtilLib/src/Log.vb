@@ -102,7 +102,7 @@ Module Log
 
         Catch ex As Exception
 
-            gstrmArchiveLog.Close()
+            gstrmArchiveLog?.Close()
             ' The unwritten message itself goes to the fallback so that it is not lost.
             ApplicationLogEvent("ArchiveLogEvent", sMessage)
 
