@@ -1,0 +1,10 @@
+#!/usr/bin/env bash
+# Builds every project into bin/ and runs every test under Mono; exits non-zero when one fails.
+set -euo pipefail
+cd "$(dirname "$0")"
+for project in stubs/SqlServer/SqlServerStandIn.vbproj stubs/SourceSafe/SourceSafe.vbproj \
+    003_CArchUtilLib/src/CArchUtilLib.vbproj 001_ArchCon/src/ArchCon.vbproj tests/ArchTests.vbproj; do
+  dotnet build "$project" -nologo -v quiet
+done
+cd bin
+MONO_IOMAP=all mono xunit.console.exe ArchTests.dll -noshadow
