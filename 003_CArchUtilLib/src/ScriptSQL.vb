@@ -39,6 +39,7 @@ Module ScriptSQL
       Else
         goSQLServer.Connect(gsSelectedSQLServer, gsSQLLoginName, gsSQLPassword)
       End If
+      giSQLVersion = goSQLServer.VersionMajor
     Catch excError As Exception
       ArchiveLogEvent("(ScriptSQL_Main) error while connecting to SQL Server " & gsSelectedSQLServer)
       ArchiveLogEvent(excError.Message)
