@@ -3,7 +3,8 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 for project in stubs/SqlServer/SqlServerStandIn.vbproj stubs/SourceSafe/SourceSafe.vbproj \
-    003_CArchUtilLib/src/CArchUtilLib.vbproj 001_ArchCon/src/ArchCon.vbproj tests/ArchTests.vbproj; do
+    003_CArchUtilLib/src/CArchUtilLib.vbproj 001_ArchCon/src/ArchCon.vbproj 002_ArchWin/src/ArchWin.vbproj \
+    tests/ArchTests.vbproj; do
   dotnet build "$project" -nologo -v quiet
 done
 cd bin

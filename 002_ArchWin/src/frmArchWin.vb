@@ -20,6 +20,11 @@ Partial Public Class frmArchWin
     ''' raised around changes the code makes itself, so they are not taken as user edits.
     ''' </summary>
     Dim bAllowFormUpdate As Boolean = False
+    ''' <summary>
+    ''' Raised while DMOLoadScript installs the admin database, so that its load does not install
+    ''' again.
+    ''' </summary>
+    Dim bInstallingAdmin As Boolean = False
     Dim iExecutionMode As Short = 1
     Friend Shared sShare As String
     Friend Shared sUserName As String
@@ -101,6 +106,50 @@ Partial Public Class frmArchWin
             sync = Nothing
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Fills both configuration tables from the admin database over the connection that the form
+    ''' fields describe. A server without the admin database gets it installed by DMOLoadScript,
+    ''' which loads again; that happens once, never in a loop.
+    ''' </summary>
+    Private Sub LoadCfg()
+        Dim bInstall As Boolean = False
+
+        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+        If ckbxUseTrusted.Checked = True Then
+            SqlConnection1.ConnectionString = "data source=" & tbxSQLServer.Text & ";initial catalog=admin;integrated security=SSPI;persist security info=False"
+        Else
+            SqlConnection1.ConnectionString = "data source=" & tbxSQLServer.Text & ";initial catalog=admin;" & "User ID=" & tbxSQLLoginName.Text & ";Password=" & _
+                tbxSQLPassword.Text & ";persist security info=False"
+        End If
+        bAllowFormUpdate = True
+        Try
+            SqlConnection1.Open()
+            dsArchUtilConfig1.Clear()
+            daSrvConfig.Fill(dsArchUtilConfig1.ArchUtilSrvConfig)
+            daDBConfig.Fill(dsArchUtilConfig1.ArchUtilDBConfig)
+            SetReadyForArchive()
+        Catch SQLexception As SqlException
+            ' 4060: the login's database, admin, is not on the server yet.
+            If SQLexception.Number = 4060 And Not bInstallingAdmin Then
+                bInstall = True
+            Else
+                MessageBox.Show(SQLexception.Message, Me.Text)
+            End If
+        Catch eException As Exception
+            MessageBox.Show(eException.Message, Me.Text)
+        Finally
+            If SqlConnection1.State = ConnectionState.Open Then SqlConnection1.Close()
+            bAllowFormUpdate = False
+        End Try
+        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+
+        If bInstall Then
+            bInstallingAdmin = True
+            DMOLoadScript()
+            bInstallingAdmin = False
+        End If
     End Sub
 
     Private Sub UpdateCfg()
@@ -364,8 +413,8 @@ Partial Public Class frmArchWin
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeLocalDTSPackages = CBool(Me.grdSrvConfig.Item(0, 2))
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeRepositoryDTSPackages = CBool(Me.grdSrvConfig.Item(0, 3))
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeJobs = CBool(Me.grdSrvConfig.Item(0, 4))
-        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeLinkedServers = CBool(Me.grdSrvConfig.Item(0, 5))
-        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeLogins = CBool(Me.grdSrvConfig.Item(0, 6))
+        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeLinkedServers = CBool(Me.grdSrvConfig.Item(0, 6))
+        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeLogins = CBool(Me.grdSrvConfig.Item(0, 5))
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeOperators = CBool(Me.grdSrvConfig.Item(0, 7))
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeServerConfiguration = CBool(Me.grdSrvConfig.Item(0, 8))
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).IncludeServerRoles = CBool(Me.grdSrvConfig.Item(0, 9))
