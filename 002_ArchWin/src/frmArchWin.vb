@@ -117,11 +117,13 @@ Partial Public Class frmArchWin
         Dim bInstall As Boolean = False
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+        ' Unpooled: a pool keeps the error of a failed open for a while, which would fail the load
+        ' that follows the admin database's install.
         If ckbxUseTrusted.Checked = True Then
-            SqlConnection1.ConnectionString = "data source=" & tbxSQLServer.Text & ";initial catalog=admin;integrated security=SSPI;persist security info=False"
+            SqlConnection1.ConnectionString = "data source=" & tbxSQLServer.Text & ";initial catalog=admin;integrated security=SSPI;persist security info=False;pooling=False"
         Else
             SqlConnection1.ConnectionString = "data source=" & tbxSQLServer.Text & ";initial catalog=admin;" & "User ID=" & tbxSQLLoginName.Text & ";Password=" & _
-                tbxSQLPassword.Text & ";persist security info=False"
+                tbxSQLPassword.Text & ";persist security info=False;pooling=False"
         End If
         bAllowFormUpdate = True
         Try
