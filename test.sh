@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 for project in stubs/SqlServer/SqlServerStandIn.vbproj stubs/SourceSafe/SourceSafe.vbproj \
     003_CArchUtilLib/src/CArchUtilLib.vbproj 001_ArchCon/src/ArchCon.vbproj 002_ArchWin/src/ArchWin.vbproj \
     tests/ArchTests.vbproj; do
-  dotnet build "$project" -nologo -v quiet
+  dotnet build "$project" -nologo -v quiet -clp:ErrorsOnly
 done
 cd bin
 MONO_IOMAP=all mono xunit.console.exe ArchTests.dll -noshadow
