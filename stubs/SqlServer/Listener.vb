@@ -150,6 +150,7 @@ Namespace SqlServerStandIn
                 Return False
             End Try
             oOut.EnvChange(1, msDatabase, "master")
+            oOut.Collation()
             oOut.LoginAck(msServer)
             oOut.EnvChange(4, PacketSize.ToString(), PacketSize.ToString())
             oOut.Done(&HFD, 0, 0)
@@ -240,6 +241,12 @@ Namespace SqlServerStandIn
             mOut.Write(CByte(iType))
             BVarChar(sNew)
             BVarChar(sOld)
+        End Sub
+
+        ' The server's collation, SQL_Latin1_General_CP1_CI_AS, that SqlClient sends its
+        ' character parameters in.
+        Friend Sub Collation()
+            mOut.Write(New Byte() {&HE3, 8, 0, 7, 5, 9, 4, &HD0, 0, &H34, 0})
         End Sub
 
         ' TDS 7.4 on the wire; the program version is SQL Server 2000's, 8.0.
