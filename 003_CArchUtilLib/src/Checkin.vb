@@ -179,10 +179,8 @@ ErrorHandler:
 							If gbCancelRequested Then
 								Exit Function
 							End If
-							' Keeps the last path segment: for "C:\work\Tables" the reversed
-							' string has "\" at position 7, so the rightmost 6 characters,
-							' "Tables", remain.
-							sFileOrFolder = Right(sFolder, InStr(StrReverse(sFolder), "\") - 1)
+							' Keeps the last path segment: "Tables" for "C:\work\Tables".
+							sFileOrFolder = Path.GetFileName(sFolder)
 							If sFileOrFolder = oItem.Name Then
 								' sub folder is already a subproject => check in contents, recursively.
 								bIsSourceSafe = True
@@ -234,7 +232,7 @@ ErrorHandler:
                         bIsSourceSafe = True
                     Else
                         For Each sFile In System.IO.Directory.GetFiles(sDirectory)
-                            sFileOrFolder = Right(sFile, InStr(StrReverse(sFile), "\") - 1)
+                            sFileOrFolder = Path.GetFileName(sFile)
                             If gbCancelRequested Then
                                 Exit Function
                             End If
@@ -348,7 +346,7 @@ ErrorHandler:
 		End If
 		
 		For	Each sFolder In System.IO.Directory.GetDirectories(sDirectory)
-			sProject = oProject.Spec & "/" & Right(sFolder, InStr(StrReverse(sFolder), "\") - 1)
+			sProject = oProject.Spec & "/" & Path.GetFileName(sFolder)
 			
 			On Error Resume Next
             oItem = oDB.VSSItem(sProject, False)
@@ -370,7 +368,7 @@ ErrorHandler:
 		Next sFolder
 		
         For Each sFile In System.IO.Directory.GetFiles(sDirectory)
-            sFileOrFolder = Right(sFile, InStr(StrReverse(sFile), "\") - 1)
+            sFileOrFolder = Path.GetFileName(sFile)
             ' vssver.scc is never added as a SourceSafe item.
             If sFileOrFolder <> "vssver.scc" Then
                 sProject = oProject.Spec & "/" & sFileOrFolder
@@ -418,7 +416,7 @@ ErrorHandler:
 		Dim sProject As String
         Dim sFile As String
 		
-		sTemp = Right(sDirectory, InStr(StrReverse(sDirectory), "\") - 1)
+		sTemp = Path.GetFileName(sDirectory)
 		If gbCancelRequested Then
 			Exit Function
 		End If
@@ -459,7 +457,7 @@ ErrorHandler:
 		Dim oItem As SourceSafeTypeLib.VSSItem
 		Dim sFileName As String
 		
-		sFileName = Right(sFile, InStr(StrReverse(sFile), "\") - 1)
+		sFileName = Path.GetFileName(sFile)
 		If gbCancelRequested Then
 			Exit Function
 		End If
@@ -505,7 +503,7 @@ ErrorHandler:
 		
 		Dim sFileorFolder As String
 		
-		sFileorFolder = Right(sFile, InStr(StrReverse(sFile), "\") - 1)
+		sFileorFolder = Path.GetFileName(sFile)
 		On Error GoTo ErrorHandler
 		If gbCancelRequested Then
 			Exit Function
