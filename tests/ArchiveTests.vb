@@ -37,6 +37,7 @@ Public Class ArchiveTests
         Dim oArchive As New CArchive
         AddHandler oArchive.ActionChange, AddressOf Archive_ActionChange
         oArchive.Archive_Main(0, StandInServer.Name, False, "sa", "secret")
+        RemoveHandler oArchive.ActionChange, AddressOf Archive_ActionChange
     End Sub
 
     <Fact>

@@ -123,7 +123,7 @@ as
 	where SQLServerName = @@SERVERNAME and DatabaseName = @DatabaseName
 GO
 create procedure dbo.InsertArchUtilChanges
-	@SQLServerName nvarchar(128), @DatabaseName nvarchar(128), @VSSItem nvarchar(128),
+	@SQLServerName nvarchar(128), @DatabaseName nvarchar(128) = null, @VSSItem nvarchar(128),
 	@VSSParent nvarchar(255), @VSSItemType nvarchar(7), @ChangeAction nvarchar(50)
 as
 	insert dbo.ArchUtilChanges (SQLServerName, DatabaseName, VSSItem, VSSParent, VSSItemType, ChangeAction)
