@@ -51,6 +51,11 @@ Public Class CheckinTests
         Assert.Contains("Add dbo.vCustomers.VIW", Changes())
         Assert.Contains("Add Sales", Changes())
 
+        ' A trigger file of an older archive, named with its owner.
+        Dim sOldTrigger As String = Path.Combine(NewFolder("old"), "dbo.trOld.TRG")
+        File.WriteAllText(sOldTrigger, "-- Trigger: trOld")
+        Item("Sales/Triggers").Add(sOldTrigger)
+
         Dim oView As XElement = Nothing
         EditServer(Sub(oSales)
                        oSales.Elements("StoredProcedure").First().Element("Script").Value &= "-- changed" & vbLf
@@ -62,6 +67,7 @@ Public Class CheckinTests
         Assert.True(Item("Sales/Views/dbo.vCustomers.VIW", True).Deleted)
         Assert.Contains("Change dbo.usp_GetCustomer.PRC", Changes())
         Assert.Contains("Delete dbo.vCustomers.VIW", Changes())
+        Assert.True(Item("Sales/Triggers/trOld.TRG", True).Deleted)
 
         EditServer(Sub(oSales) oSales.Add(oView))
         Archive()
