@@ -1,0 +1,80 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports ArchWin
+Imports Xunit
+
+' ArchWin's load, install and save, through the form's own menu handlers, against the stand-in
+' server.
+<Collection("StandInServer")>
+Public Class ArchWinTests
+    Implements IDisposable
+
+    Private ReadOnly mServer As StandInServer
+    Private ReadOnly mForm As New frmArchWin
+
+    Public Sub New(ByVal oServer As StandInServer)
+        mServer = oServer
+        mForm.Show()
+        ' The menu handlers refresh the active form, so the window must become active first: with
+        ' no window manager on the test display, giving it the input focus does that.
+        Application.DoEvents()
+        Process.Start("xdotool", "windowfocus " & mForm.Handle.ToInt64()).WaitForExit()
+        Dim oWait As Stopwatch = Stopwatch.StartNew()
+        While Form.ActiveForm IsNot mForm AndAlso oWait.ElapsedMilliseconds < 5000
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        End While
+        mForm.tbxSQLServer.Text = StandInServer.Name
+        mForm.ckbxUseTrusted.Checked = False
+        mForm.tbxSQLLoginName.Text = "sa"
+        mForm.tbxSQLPassword.Text = "secret"
+    End Sub
+
+    Private Sub Click(ByVal sHandler As String)
+        GetType(frmArchWin).GetMethod(sHandler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(mForm, {mForm, EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    Private Function DBRow(ByVal sDatabase As String) As Integer
+        For i As Integer = 0 To mForm.dsArchUtilConfig1.ArchUtilDBConfig.Rows.Count - 1
+            If CStr(mForm.grdDBConfig.Item(i, 0)) = sDatabase Then Return i
+        Next
+        Return -1
+    End Function
+
+    <Fact>
+    Public Sub LoadInstallsTheAdminDatabaseOnceAndShowsTheConfiguration()
+        mServer.Reset(False)
+        Click("mnuLoadConfig_Click")
+
+        Assert.Single(XDocument.Load(mServer.FilePath).Root.Elements("Database").Where(Function(d) CStr(d.@Name) = "admin"))
+        Assert.Equal("Unlicensed Trial Software", mForm.tbxLicenseCode.Text)
+        Assert.Equal("None - Script Only", mForm.tbxVSSShare.Text)
+        Assert.Equal(4, mForm.dsArchUtilConfig1.ArchUtilDBConfig.Rows.Count)
+        Assert.True(CBool(mForm.grdSrvConfig.Item(0, 5)))
+    End Sub
+
+    <Fact>
+    Public Sub SaveWritesTheEditsAndLoadShowsThemAgain()
+        mServer.Reset(True)
+        Click("mnuLoadConfig_Click")
+        Dim sWork As String = NewFolder("work") & "/"
+        mForm.tbxLocalWorkFolder.Text = sWork
+        mForm.grdSrvConfig.Item(0, 5) = False
+        mForm.grdDBConfig.Item(DBRow("Sales"), 8) = False
+        Click("mnuSaveConfig_Click")
+
+        mForm.dsArchUtilConfig1.Clear()
+        Click("mnuLoadConfig_Click")
+        Dim oSrv As DataRow = mForm.dsArchUtilConfig1.ArchUtilSrvConfig.Rows(0)
+        Assert.Equal(sWork & "\", oSrv("LocalWorkingFolder"))
+        Assert.False(CBool(oSrv("IncludeLogins")))
+        Assert.True(CBool(oSrv("IncludeLinkedServers")))
+        Assert.False(CBool(mForm.grdDBConfig.Item(DBRow("Sales"), 8)))
+        Assert.True(CBool(mForm.grdDBConfig.Item(DBRow("master"), 8)))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mForm.Dispose()
+    End Sub
+End Class
