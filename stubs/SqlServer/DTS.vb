@@ -23,6 +23,10 @@ Namespace DTS
             Return New DtsCollection(Of T)(X.Elements(sElement).Select(Function(e) DtsCollection(Of T).Make(e)))
         End Function
 
+        Protected Function ColumnsOf(ByVal sElement As String) As Columns
+            Return New Columns(X.Elements(sElement).Select(Function(e) New Column(e)))
+        End Function
+
         Public ReadOnly Property Name() As String
             Get
                 Return A("Name")
@@ -290,12 +294,12 @@ Namespace DTS
         End Property
         Public ReadOnly Property SourceColumns() As Columns
             Get
-                Return New Columns(X.Elements("SourceColumn").Select(Function(e) New Column(e)))
+                Return ColumnsOf("SourceColumn")
             End Get
         End Property
         Public ReadOnly Property DestinationColumns() As Columns
             Get
-                Return New Columns(X.Elements("DestinationColumn").Select(Function(e) New Column(e)))
+                Return ColumnsOf("DestinationColumn")
             End Get
         End Property
         Public ReadOnly Property TransformServerProperties() As Properties
@@ -346,22 +350,22 @@ Namespace DTS
         End Property
         Public ReadOnly Property InsertQueryColumns() As Columns
             Get
-                Return New Columns(X.Elements("InsertQueryColumn").Select(Function(e) New Column(e)))
+                Return ColumnsOf("InsertQueryColumn")
             End Get
         End Property
         Public ReadOnly Property UpdateQueryColumns() As Columns
             Get
-                Return New Columns(X.Elements("UpdateQueryColumn").Select(Function(e) New Column(e)))
+                Return ColumnsOf("UpdateQueryColumn")
             End Get
         End Property
         Public ReadOnly Property DeleteQueryColumns() As Columns
             Get
-                Return New Columns(X.Elements("DeleteQueryColumn").Select(Function(e) New Column(e)))
+                Return ColumnsOf("DeleteQueryColumn")
             End Get
         End Property
         Public ReadOnly Property UserQueryColumns() As Columns
             Get
-                Return New Columns(X.Elements("UserQueryColumn").Select(Function(e) New Column(e)))
+                Return ColumnsOf("UserQueryColumn")
             End Get
         End Property
     End Class
