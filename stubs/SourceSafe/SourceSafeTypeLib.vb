@@ -178,26 +178,23 @@ Namespace SourceSafeTypeLib
             If Child(sName).Any() Then Throw New COMException("An item with the name " & sName & " already exists", -2147166575)
         End Sub
 
-        ' Spec may be a whole path or a name; the project is made under this one.
-        Public Function NewSubproject(ByVal Name As String, Optional ByVal Comment As String = "") As VSSItem
-            Dim sName As String = Name.TrimEnd("/"c).Split("/"c).Last()
+        ' A new project or file under this project, with its first version.
+        Private Function NewItem(ByVal sKind As String, ByVal sName As String, ByVal sAction As String, ByVal sComment As String, ByVal sText As String) As VSSItem
             CheckNew(sName)
-            Dim oNode As New XElement("Project", New XAttribute("Name", sName))
+            Dim oNode As New XElement(sKind, New XAttribute("Name", sName))
             X.Add(oNode)
             Dim oItem As New VSSItem(mDB, oNode)
-            oItem.AddVersion("Created", Comment, Nothing)
+            oItem.AddVersion(sAction, sComment, sText)
             Return oItem
         End Function
 
+        ' Spec may be a whole path or a name; the project is made under this one.
+        Public Function NewSubproject(ByVal Name As String, Optional ByVal Comment As String = "") As VSSItem
+            Return NewItem("Project", Name.TrimEnd("/"c).Split("/"c).Last(), "Created", Comment, Nothing)
+        End Function
+
         Public Function Add(ByVal Local As String, Optional ByVal Comment As String = "", Optional ByVal iFlags As Integer = 0) As VSSItem
-            Dim sName As String = Path.GetFileName(Local)
-            CheckNew(sName)
-            Dim sText As String = File.ReadAllText(Local)
-            Dim oNode As New XElement("File", New XAttribute("Name", sName))
-            X.Add(oNode)
-            Dim oItem As New VSSItem(mDB, oNode)
-            oItem.AddVersion("Added", Comment, sText)
-            Return oItem
+            Return NewItem("File", Path.GetFileName(Local), "Added", Comment, File.ReadAllText(Local))
         End Function
 
         Public Sub Checkout(Optional ByVal Comment As String = "", Optional ByVal Local As String = "", Optional ByVal iFlags As Integer = 0)

@@ -20,7 +20,11 @@ Namespace DTS
         End Function
 
         Protected Function Children(Of T As DtsObject)(ByVal sElement As String) As DtsCollection(Of T)
-            Return New DtsCollection(Of T)(X.Elements(sElement).Select(Function(e) DtsCollection(Of T).Make(e)))
+            Return Children(Of T)(X, sElement)
+        End Function
+
+        Protected Shared Function Children(Of T As DtsObject)(ByVal oParent As XElement, ByVal sElement As String) As DtsCollection(Of T)
+            Return New DtsCollection(Of T)(oParent.Elements(sElement).Select(Function(e) DtsCollection(Of T).Make(e)))
         End Function
 
         Protected Function ColumnsOf(ByVal sElement As String) As Columns
@@ -422,25 +426,25 @@ Namespace DTS
 
         Public ReadOnly Property GlobalVariables() As DtsCollection(Of GlobalVariable2)
             Get
-                Return New DtsCollection(Of GlobalVariable2)(mPackage.Elements("GlobalVariable").Select(Function(e) New GlobalVariable2(e)))
+                Return Children(Of GlobalVariable2)(mPackage, "GlobalVariable")
             End Get
         End Property
 
         Public ReadOnly Property Connections() As DtsCollection(Of Connection2)
             Get
-                Return New DtsCollection(Of Connection2)(mPackage.Elements("Connection").Select(Function(e) New Connection2(e)))
+                Return Children(Of Connection2)(mPackage, "Connection")
             End Get
         End Property
 
         Public ReadOnly Property Steps() As DtsCollection(Of Step2)
             Get
-                Return New DtsCollection(Of Step2)(mPackage.Elements("Step").Select(Function(e) New Step2(e)))
+                Return Children(Of Step2)(mPackage, "Step")
             End Get
         End Property
 
         Public ReadOnly Property Tasks() As DtsCollection(Of Task)
             Get
-                Return New DtsCollection(Of Task)(mPackage.Elements("Task").Select(Function(e) DtsCollection(Of Task).Make(e)))
+                Return Children(Of Task)(mPackage, "Task")
             End Get
         End Property
     End Class
