@@ -121,6 +121,11 @@ Public Class ArchiveTests
         Assert.Contains("oConnection.Password = InputBox(""Enter password for user 'crm'""", sLocal)
         Assert.Contains(".SourcePassword = InputBox(""Enter password for user 'crmftp'""", sLocal)
         Assert.Contains("Set oTransProps = oTransformation.TransformServerProperties", sLocal)
+        ' Non-default OLE DB properties are scripted; a default one (Mode) is not.
+        Assert.Contains("oConnection.ConnectionProperties(""Data Source"").Value = ""D:\Export\customers.txt""", sLocal)
+        Assert.Contains("oConnection.ConnectionProperties(""Row Delimiter"").Value = ""/r/n""", sLocal)
+        Assert.DoesNotContain("ConnectionProperties(""Mode"")", sLocal)
+        Assert.DoesNotContain("(ScriptConnectionProperty)", Text(Root("Archive.log")))
         Assert.Contains("DynamicProperties Assignments not scriptable", Text(Root("DTSPackagesRepository", "Export Orders.VBS")))
     End Sub
 

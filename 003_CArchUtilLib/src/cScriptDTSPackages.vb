@@ -952,10 +952,6 @@ Friend Class cScriptDTSPackages
     End Function
 
     ''' <summary>
-    ''' Every line of the script passes through here. Each indent level adds TABSIZE spaces, and
-    ''' strmTextWriter must be open.
-    ''' </summary>
-    ''' <summary>
     ''' Scripts each package of the selected server kept in the storage that sStorageType names:
     ''' SQL Server for "DTSPackagesLocal", the repository (msdb) for "DTSPackagesRepository". Each
     ''' package goes to its own file in gsWorkingFolderRoot\sStorageType\.
@@ -999,6 +995,10 @@ Friend Class cScriptDTSPackages
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Every line of the script passes through here. Each indent level adds TABSIZE spaces, and
+    ''' strmTextWriter must be open.
+    ''' </summary>
     Public Sub Scriptout(ByRef sText As String, Optional ByRef nIndent As Short = 0)
         'add indent
         Dim nLeftLen As Short

@@ -143,7 +143,7 @@ Namespace DTS
         Public Shadows ReadOnly Property Properties() As Properties
             Get
                 Return New Properties(New [Property]() { _
-                    New [Property](New XElement("Property", New XAttribute("Name", "IsDefaultValue"), New XAttribute("Value", A("IsDefaultValue") = "true"), New XAttribute("Type", VariantType.Boolean))), _
+                    New [Property](New XElement("Property", New XAttribute("Name", "IsDefaultValue"), New XAttribute("Value", A("IsDefaultValue") = "true"), New XAttribute("Type", CInt(VariantType.Boolean)))), _
                     ValueProperty})
             End Get
         End Property
