@@ -9,12 +9,13 @@ Imports Xunit
 Public Class CheckinTests
     Private ReadOnly mServer As StandInServer
     Private ReadOnly msShare As String = NewFolder("vss")
+    Private ReadOnly msWork As String = NewFolder("work")
 
     Public Sub New(ByVal oServer As StandInServer)
         mServer = oServer
         mServer.Reset(True)
         File.WriteAllText(Path.Combine(msShare, "SRCSAFE.INI"), "User = archie,vsspw" & vbLf)
-        mServer.Configure("LocalWorkingFolder", NewFolder("work") & "/", "VSSShare", msShare & "/", "VSSRootProject", "$/Archive", _
+        mServer.Configure("LocalWorkingFolder", msWork & "/", "VSSShare", msShare & "/", "VSSRootProject", "$/Archive", _
             "VSSUserName", "archie", "VSSPassword", "vsspw")
     End Sub
 
@@ -68,6 +69,12 @@ Public Class CheckinTests
         Assert.Contains("Change dbo.usp_GetCustomer.PRC", Changes())
         Assert.Contains("Delete dbo.vCustomers.VIW", Changes())
         Assert.True(Item("Sales/Triggers/trOld.TRG", True).Deleted)
+        ' The view's trigger went with it; the table's trigger beside it stays, on disk and in
+        ' SourceSafe, and the emptied Views folder is no error.
+        Assert.True(Item("Sales/Triggers/trvCustomersInsert.TRG", True).Deleted)
+        Assert.False(Item("Sales/Triggers/trCustomersAudit.TRG").Deleted)
+        Assert.True(File.Exists(Path.Combine(msWork, "ARCHSRV", "Sales", "Triggers", "trCustomersAudit.TRG")))
+        Assert.DoesNotContain("(Checkin) error", File.ReadAllText(Path.Combine(msWork, "ARCHSRV", "Archive.log")))
 
         EditServer(Sub(oSales) oSales.Add(oView))
         Archive()

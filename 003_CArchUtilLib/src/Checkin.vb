@@ -290,6 +290,7 @@ ErrorHandler:
 			If Not (bIsSourceSafe Or oItem.Deleted) Then
 				If oItem.Type = 1 Then
 					Log.ArchiveLogEvent(Space(5 * iLevel) & "Delete File: " & oItem.Name)
+					sFile = Path.Combine(sDirectory, oItem.Name)
 					If oItem.IsCheckedOut = 0 Then
 						oItem.Checkout("Checked out by Sam Sample's DDL Archive Utility", sFile, VSSFlags.VSSFLAG_GETYES)
 					End If
