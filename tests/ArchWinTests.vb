@@ -69,6 +69,9 @@ Public Class ArchWinTests
         Dim oSrv As DataRow = mForm.dsArchUtilConfig1.ArchUtilSrvConfig.Rows(0)
         Assert.Equal(sWork & "\", oSrv("LocalWorkingFolder"))
         Assert.False(CBool(oSrv("IncludeLogins")))
+        ' A flag that no edit touched keeps its stored value, in the first row too.
+        Assert.Equal("1", CStr(StandInServer.AdminTable(XDocument.Load(mServer.FilePath), "ArchUtilSrvConfig").Element("Row").@IncludeAlerts))
+        Assert.True(CBool(mForm.grdSrvConfig.Item(0, 0)))
         Assert.True(CBool(oSrv("IncludeLinkedServers")))
         Assert.False(CBool(mForm.grdDBConfig.Item(DBRow("Sales"), 8)))
         Assert.True(CBool(mForm.grdDBConfig.Item(DBRow("master"), 8)))

@@ -128,6 +128,14 @@ Partial Public Class frmArchWin
         bAllowFormUpdate = True
         Try
             SqlConnection1.Open()
+            ' Under Mono, a bool column paints row 0 from an edit that has not begun, and commits
+            ' that empty edit as False; ending each column's edit unsaved drops it.
+            For Each oColumn As DataGridColumnStyle In DataGridTableSrvConfig.GridColumnStyles
+                grdSrvConfig.EndEdit(oColumn, 0, True)
+            Next
+            For Each oColumn As DataGridColumnStyle In DataGridTableStyle1.GridColumnStyles
+                grdDBConfig.EndEdit(oColumn, 0, True)
+            Next
             dsArchUtilConfig1.Clear()
             daSrvConfig.Fill(dsArchUtilConfig1.ArchUtilSrvConfig)
             daDBConfig.Fill(dsArchUtilConfig1.ArchUtilDBConfig)
