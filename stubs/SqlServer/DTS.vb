@@ -156,15 +156,8 @@ Namespace DTS
         End Sub
     End Class
 
-    Public Class GlobalVariable
-        Inherits DtsObject
-        Friend Sub New(ByVal oElement As XElement)
-            MyBase.New(oElement)
-        End Sub
-    End Class
-
     Public Class GlobalVariable2
-        Inherits GlobalVariable
+        Inherits DtsObject
         Friend Sub New(ByVal oElement As XElement)
             MyBase.New(oElement)
         End Sub
@@ -183,11 +176,6 @@ Namespace DTS
         Public ReadOnly Property UserID() As String
             Get
                 Return A("UserID")
-            End Get
-        End Property
-        Public ReadOnly Property Password() As String
-            Get
-                Return A("Password")
             End Get
         End Property
         Public ReadOnly Property UseTrustedConnection() As Boolean
@@ -245,11 +233,6 @@ Namespace DTS
         Friend Sub New(ByVal oElement As XElement)
             MyBase.New(oElement)
         End Sub
-        Public ReadOnly Property Description() As String
-            Get
-                Return A("Description")
-            End Get
-        End Property
         Public ReadOnly Property CustomTaskID() As String
             Get
                 Return A("CustomTaskID")

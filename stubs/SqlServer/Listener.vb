@@ -187,28 +187,17 @@ Namespace SqlServerStandIn
         End Sub
 
         ' A parameter's value as text, Nothing for NULL: the types that SqlClient sends for the
-        ' code's parameters (character types, integers and bits).
+        ' code's parameters (nvarchar and varchar).
         Private Shared Function ReadValue(ByVal oReader As BinaryReader) As String
             Dim iType As Integer = oReader.ReadByte()
             Select Case iType
-                Case &HE7, &HA7, &HEF, &HAF
+                Case &HE7, &HA7
                     oReader.ReadUInt16()
                     oReader.ReadBytes(5)
                     Dim iLength As Integer = oReader.ReadUInt16()
                     If iLength = &HFFFF Then Return Nothing
                     Dim abValue As Byte() = oReader.ReadBytes(iLength)
-                    Return If(iType = &HE7 OrElse iType = &HEF, Encoding.Unicode.GetString(abValue), Encoding.GetEncoding(1252).GetString(abValue))
-                Case &H26, &H68
-                    oReader.ReadByte()
-                    Dim iLength As Integer = oReader.ReadByte()
-                    If iLength = 0 Then Return Nothing
-                    Dim abValue As Byte() = oReader.ReadBytes(iLength)
-                    If iType = &H68 Then Return If(abValue(0) <> 0, "1", "0")
-                    Dim lValue As Long = 0
-                    For i As Integer = iLength - 1 To 0 Step -1
-                        lValue = (lValue << 8) Or abValue(i)
-                    Next
-                    Return lValue.ToString()
+                    Return If(iType = &HE7, Encoding.Unicode.GetString(abValue), Encoding.GetEncoding(1252).GetString(abValue))
                 Case Else
                     Throw New ServerException(8016, "The stand-in server cannot read a parameter of TDS type " & iType & ".")
             End Select

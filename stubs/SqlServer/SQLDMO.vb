@@ -16,14 +16,13 @@ Namespace SQLDMO
         SQLDMOScript2_Default = 0
     End Enum
 
+    ' The code passes its numbers through CType; an Enum needs one member.
     Public Enum SQLDMO_PRIVILEGE_TYPE
         SQLDMOPriv_AllObjectPrivs = 63
-        SQLDMOPriv_AllDatabasePrivs = 130944
     End Enum
 
     Public Enum SQLDMO_EXEC_TYPE
         SQLDMOExec_Default = 0
-        SQLDMOExec_NoCommandTerm = 1
         SQLDMOExec_ContinueOnError = 2
     End Enum
 
