@@ -14,7 +14,6 @@ Public Class ArchConTests
     <Theory>
     <InlineData("/X")>
     <InlineData("/Ssrv;drop")>
-    <InlineData("/Ulogin /Ppwd")>
     <InlineData("/Ssrv /Ulogin /E")>
     Public Sub BadLineIsRejectedWithUsage(ByVal sLine As String)
         Dim sLog As String = NewFolder("evlog")

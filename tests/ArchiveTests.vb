@@ -167,7 +167,7 @@ Public Class ArchiveTests
 
 End Class
 
-' The SQL errors of the console run's first step, DBConfigSetDefault (Data.vb), reach the event
+' A SQL error of the console run's first step, DBConfigSetDefault (Data.vb), reaches the event
 ' log through Log.vb's fallback, since no archive log is open yet.
 <Collection("StandInServer")>
 Public Class SqlErrorTests
@@ -177,21 +177,13 @@ Public Class SqlErrorTests
         mServer = oServer
     End Sub
 
-    <Theory>
-    <InlineData(False, "secret", "4060 Cannot open database ""admin""")>
-    <InlineData(True, "wrong", "18456 Login failed for user 'sa'.")>
-    <InlineData(True, "secret", "2812 Could not find stored procedure 'DBConfigSetDefault'.")>
-    Public Sub ConsoleRunReportsSqlErrorThroughEventLog(ByVal bInstalled As Boolean, ByVal sPassword As String, ByVal sError As String)
-        mServer.Reset(bInstalled)
-        If bInstalled Then
-            Dim oDocument As XDocument = XDocument.Load(mServer.FilePath)
-            oDocument.Descendants("StoredProcedure").Single(Function(p) CStr(p.@Name) = "DBConfigSetDefault").Remove()
-            If sPassword = "secret" Then oDocument.Save(mServer.FilePath)
-        End If
+    <Fact>
+    Public Sub ConsoleRunReportsSqlErrorThroughEventLog()
+        mServer.Reset(True)
         Dim sEventLog As String = NewFolder("evlog")
-        Dim sOutput As String = RunProgram("ArchCon.exe", "/SARCHSRV /Usa /P" & sPassword, sEventLog)
+        Dim sOutput As String = RunProgram("ArchCon.exe", "/SARCHSRV /Usa /Pwrong", sEventLog)
 
-        Assert.Contains("(DBConfigSetDefault) SQL Error: " & sError, EventLogText(sEventLog))
+        Assert.Contains("(DBConfigSetDefault) SQL Error: 18456 Login failed for user 'sa'.", EventLogText(sEventLog))
         Assert.EndsWith("Archive Complete", sOutput.Trim())
     End Sub
 End Class

@@ -102,7 +102,7 @@ Module Log
 
         Catch ex As Exception
 
-            gstrmArchiveLog?.Close()
+            If Not gstrmArchiveLog Is Nothing Then gstrmArchiveLog.Close()
             ' The unwritten message itself goes to the fallback so that it is not lost.
             ApplicationLogEvent("ArchiveLogEvent", sMessage)
 
