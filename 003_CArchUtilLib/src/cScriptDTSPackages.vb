@@ -192,7 +192,7 @@ Friend Class cScriptDTSPackages
             End If
             'Script the save command......
             If sStorageType = "DTSPackagesLocal" Then
-                If iTrusted = 1 Then
+                If iTrusted = 0 Then
                     Scriptout("Dim SQLPassword ' As Integer", 1)
                     ' The password is asked for when the generated script runs, so it is never
                     ' written into the script.
@@ -202,7 +202,7 @@ Friend Class cScriptDTSPackages
                     Scriptout("goPackage.SaveToSQLServer """ & gsSelectedSQLServer & """, """", """", " & iTrusted, 1)
                 End If
             Else
-                If iTrusted = 1 Then
+                If iTrusted = 0 Then
                     Scriptout("Dim SQLPassword ' As Integer", 1)
                     Scriptout("SQLPassword = InputBox(""Enter password for SQL Login '" & gsSQLLoginName & "' on server '" & gsSelectedSQLServer & "' to save package '" & strPackageName & "'", 1)
                     Scriptout("goPackage.SaveToRepository """ & gsSelectedSQLServer & """, ""msdb"", """ & gsSQLLoginName & """, SQLPassword, " & iTrusted, 1)
