@@ -35,6 +35,12 @@ Public Class ArchWinTests
         Application.DoEvents()
     End Sub
 
+    ' A user's click on a grid cell: the grid makes the cell current, then raises its Click.
+    Private Sub ClickCell(ByVal oGrid As DataGrid, ByVal iRow As Integer, ByVal iColumn As Integer)
+        oGrid.CurrentCell = New DataGridCell(iRow, iColumn)
+        Click(oGrid.Name & "_CurrentCellChanged")
+    End Sub
+
     Private Function DBRow(ByVal sDatabase As String) As Integer
         For i As Integer = 0 To mForm.dsArchUtilConfig1.ArchUtilDBConfig.Rows.Count - 1
             If CStr(mForm.grdDBConfig.Item(i, 0)) = sDatabase Then Return i
@@ -60,8 +66,9 @@ Public Class ArchWinTests
         Click("mnuLoadConfig_Click")
         Dim sWork As String = NewFolder("work") & "/"
         mForm.tbxLocalWorkFolder.Text = sWork
-        mForm.grdSrvConfig.Item(0, 5) = False
-        mForm.grdDBConfig.Item(DBRow("Sales"), 8) = False
+        ClickCell(mForm.grdSrvConfig, 0, 5)
+        ClickCell(mForm.grdDBConfig, DBRow("Sales"), 8)
+        ClickCell(mForm.grdDBConfig, 0, 3)
         Click("mnuSaveConfig_Click")
 
         mForm.dsArchUtilConfig1.Clear()
@@ -74,6 +81,7 @@ Public Class ArchWinTests
         Assert.True(CBool(mForm.grdSrvConfig.Item(0, 0)))
         Assert.True(CBool(oSrv("IncludeLinkedServers")))
         Assert.False(CBool(mForm.grdDBConfig.Item(DBRow("Sales"), 8)))
+        Assert.False(CBool(mForm.grdDBConfig.Item(0, 3)))
         Assert.True(CBool(mForm.grdDBConfig.Item(DBRow("master"), 8)))
     End Sub
 

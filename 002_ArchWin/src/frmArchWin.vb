@@ -617,6 +617,9 @@ Partial Public Class frmArchWin
     Private Sub grdDBConfig_CurrentCellChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grdDBConfig.Click
         Try
             Me.grdDBConfig.Item(Me.grdDBConfig.CurrentCell) = Not Me.grdDBConfig.Item(Me.grdDBConfig.CurrentCell)
+            ' Under Mono the bool column's edit still holds the value from before the flip; ending
+            ' that edit unsaved keeps it from being committed back.
+            Me.grdDBConfig.EndEdit(DataGridTableStyle1.GridColumnStyles(Me.grdDBConfig.CurrentCell.ColumnNumber), Me.grdDBConfig.CurrentCell.RowNumber, True)
             SetConfigDataDirty()
         Catch eException As Exception
             'Catchall if clicked on something other than a checkbox
@@ -626,6 +629,7 @@ Partial Public Class frmArchWin
     Private Sub grdSrvConfig_CurrentCellChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grdSrvConfig.Click
         Try
             Me.grdSrvConfig.Item(Me.grdSrvConfig.CurrentCell) = Not Me.grdSrvConfig.Item(Me.grdSrvConfig.CurrentCell)
+            Me.grdSrvConfig.EndEdit(DataGridTableSrvConfig.GridColumnStyles(Me.grdSrvConfig.CurrentCell.ColumnNumber), Me.grdSrvConfig.CurrentCell.RowNumber, True)
             SetConfigDataDirty()
         Catch eException As Exception
             'Do Nothing
