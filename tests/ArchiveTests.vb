@@ -126,7 +126,7 @@ Public Class ArchiveTests
         Assert.Contains("oConnection.ConnectionProperties(""Row Delimiter"").Value = ""/r/n""", sLocal)
         Assert.DoesNotContain("ConnectionProperties(""Mode"")", sLocal)
         ' The trial archive runs as sa, so the save call names that login and asks for its password.
-        Assert.Contains("SQLPassword = InputBox(""Enter password for SQL Login 'sa'", sLocal)
+        Assert.Matches("(?m)^\s*SQLPassword = InputBox\(""Enter password for SQL Login 'sa' on server 'ARCHSRV' to save package 'Load Customers'""\)\r?$", sLocal)
         Assert.Contains("goPackage.SaveToSQLServer ""ARCHSRV"", ""sa"", SQLPassword, 0", sLocal)
         Assert.DoesNotContain("(ScriptConnectionProperty)", Text(Root("Archive.log")))
         Assert.Contains("DynamicProperties Assignments not scriptable", Text(Root("DTSPackagesRepository", "Export Orders.VBS")))

@@ -196,7 +196,7 @@ Friend Class cScriptDTSPackages
                     Scriptout("Dim SQLPassword ' As Integer", 1)
                     ' The password is asked for when the generated script runs, so it is never
                     ' written into the script.
-                    Scriptout("SQLPassword = InputBox(""Enter password for SQL Login '" & gsSQLLoginName & "' on server '" & gsSelectedSQLServer & "' to save package '" & strPackageName & "'", 1)
+                    Scriptout("SQLPassword = InputBox(""Enter password for SQL Login '" & gsSQLLoginName & "' on server '" & gsSelectedSQLServer & "' to save package '" & strPackageName & "'"")", 1)
                     Scriptout("goPackage.SaveToSQLServer """ & gsSelectedSQLServer & """, """ & gsSQLLoginName & """, SQLPassword, " & iTrusted, 1)
                 Else
                     Scriptout("goPackage.SaveToSQLServer """ & gsSelectedSQLServer & """, """", """", " & iTrusted, 1)
@@ -204,7 +204,7 @@ Friend Class cScriptDTSPackages
             Else
                 If iTrusted = 0 Then
                     Scriptout("Dim SQLPassword ' As Integer", 1)
-                    Scriptout("SQLPassword = InputBox(""Enter password for SQL Login '" & gsSQLLoginName & "' on server '" & gsSelectedSQLServer & "' to save package '" & strPackageName & "'", 1)
+                    Scriptout("SQLPassword = InputBox(""Enter password for SQL Login '" & gsSQLLoginName & "' on server '" & gsSelectedSQLServer & "' to save package '" & strPackageName & "'"")", 1)
                     Scriptout("goPackage.SaveToRepository """ & gsSelectedSQLServer & """, ""msdb"", """ & gsSQLLoginName & """, SQLPassword, " & iTrusted, 1)
                 Else
                     Scriptout("goPackage.SaveToRepository """ & gsSelectedSQLServer & """, ""msdb"", """", """", " & iTrusted, 1)
