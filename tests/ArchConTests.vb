@@ -15,13 +15,15 @@ Public Class ArchConTests
     <InlineData("/X")>
     <InlineData("/Ssrv;drop")>
     <InlineData("/Ssrv /Ulogin /E")>
+    <InlineData("/Ssrv /Ulogin /Psecret /E")>
     Public Sub BadLineIsRejectedWithUsage(ByVal sLine As String)
         Dim sLog As String = NewFolder("evlog")
         Dim sOutput As String = RunProgram("ArchCon.exe", sLine, sLog)
-        Assert.StartsWith("Invalid command line. (" & sLine & ")", sOutput)
+        Assert.StartsWith("Invalid command line. (" & sLine.Replace("/Psecret", "/P*****") & ")", sOutput)
         Assert.Contains("usage: [path]\ArchCon", sOutput)
         Assert.DoesNotContain("Archive in Progress", sOutput)
         Assert.Contains("Archive Utility Console Error.", EventLogText(sLog))
+        Assert.DoesNotContain("secret", sOutput & EventLogText(sLog))
     End Sub
 
 End Class

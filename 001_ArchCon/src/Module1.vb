@@ -80,7 +80,8 @@ Module Module1
         ' Errors out if too many args or unknown arg is found
         If Not blnOK Then
             ' Usage will be displayed
-            sTmp = "Invalid command line. (" & sCommand & ")" & vbCrLf & vbCrLf & _
+            ' The password after /P is masked, so it reaches neither the console nor the event log.
+            sTmp = "Invalid command line. (" & Regex.Replace(sCommand, "(?i)(?<=/P)[^/]*?(?=\s*(/|$))", "*****") & ")" & vbCrLf & vbCrLf & _
                     Space(2) & sUsage
 
             WriteEventLogEntry(sTmp, "Error")
@@ -90,13 +91,12 @@ Module Module1
         Console.WriteLine("Archive in Progress")
         Try
             mArchive.Archive_Main(iParam, sSrvr, blnTrusted, sLogin, sPwd)
+            Console.WriteLine("Archive Complete")
         Catch ex As Exception
             WriteEventLogEntry(ex.Message, "Error")
         Finally
             mArchive.Dispose()
         End Try
-        ' This is printed even if Archive_Main threw, because the catch above handles the error.
-        Console.WriteLine("Archive Complete")
 
     End Sub
 
@@ -125,6 +125,7 @@ Module Module1
         ElseIf sType = "Info" Then
             myLog.WriteEntry("Archive Utility Console Message." & vbCrLf & message, EventLogEntryType.Information, 0)
         End If
+        myLog.Dispose()
     End Sub
 
 End Module
