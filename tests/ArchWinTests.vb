@@ -35,6 +35,23 @@ Public Class ArchWinTests
         Application.DoEvents()
     End Sub
 
+    ' Clicks as Click does, answering each message box the form shows as its user would; gives
+    ' how many there were.
+    Private Function ClickPastMessages(ByVal sHandler As String) As Integer
+        Dim iShown As Integer = 0
+        Using oTimer As New Timer With {.Interval = 200}
+            AddHandler oTimer.Tick, Sub()
+                                        For Each oBox As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot mForm).ToList()
+                                            iShown += 1
+                                            oBox.Close()
+                                        Next
+                                    End Sub
+            oTimer.Start()
+            Click(sHandler)
+        End Using
+        Return iShown
+    End Function
+
     ' A user's click on a grid cell: the grid makes the cell current, then raises its Click.
     Private Sub ClickCell(ByVal oGrid As DataGrid, ByVal iRow As Integer, ByVal iColumn As Integer)
         oGrid.CurrentCell = New DataGridCell(iRow, iColumn)
@@ -63,12 +80,22 @@ Public Class ArchWinTests
     <Fact>
     Public Sub SaveWritesTheEditsAndLoadShowsThemAgain()
         mServer.Reset(True)
+        ' The login typed before any load leaves nothing to save.
+        Assert.False(mForm.mnuSaveConfig.Enabled)
         Click("mnuLoadConfig_Click")
         Dim sWork As String = NewFolder("work") & "/"
         mForm.tbxLocalWorkFolder.Text = sWork
         ClickCell(mForm.grdSrvConfig, 0, 5)
         ClickCell(mForm.grdDBConfig, DBRow("Sales"), 8)
         ClickCell(mForm.grdDBConfig, 0, 3)
+        ' An emptied work folder and a failed login are reported, and the edits wait for the save
+        ' that works.
+        mForm.tbxLocalWorkFolder.Text = ""
+        Assert.Equal(1, ClickPastMessages("mnuSaveConfig_Click"))
+        mForm.tbxLocalWorkFolder.Text = sWork
+        mForm.tbxSQLPassword.Text = "wrong"
+        Assert.Equal(1, ClickPastMessages("mnuSaveConfig_Click"))
+        mForm.tbxSQLPassword.Text = "secret"
         Click("mnuSaveConfig_Click")
 
         mForm.dsArchUtilConfig1.Clear()

@@ -533,8 +533,8 @@ Partial Public Class frmArchWin
         '
         'ckbxUseTrusted
         '
-        Me.ckbxUseTrusted.Checked = CType(AppSettingsReader1.GetValue("ckbxUseTrusted.Checked", GetType(System.Boolean)), Boolean)
         Me.ckbxUseTrusted.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.ckbxUseTrusted.Checked = CType(AppSettingsReader1.GetValue("ckbxUseTrusted.Checked", GetType(System.Boolean)), Boolean)
         Me.ckbxUseTrusted.Location = New System.Drawing.Point(24, 56)
         Me.ckbxUseTrusted.Name = "ckbxUseTrusted"
         Me.ckbxUseTrusted.Size = New System.Drawing.Size(128, 16)

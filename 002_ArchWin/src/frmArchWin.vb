@@ -89,6 +89,7 @@ Partial Public Class frmArchWin
             Dim script As String
             Dim Reader As TextReader = File.OpenText(sLoc)
             script = Reader.ReadToEnd
+            Reader.Close()
             If ckbxUseTrusted.Checked Then
                 sync.LoginSecure = True
                 sync.Connect(tbxSQLServer.Text)
@@ -180,6 +181,7 @@ Partial Public Class frmArchWin
             ' Server settings are written before database settings, over the same open connection.
             daSrvConfig.Update(dsArchUtilConfig1.ArchUtilSrvConfig)
             daDBConfig.Update(dsArchUtilConfig1.ArchUtilDBConfig)
+            dsArchUtilConfig1.AcceptChanges()
             SetReadyForArchive()
         Catch SQLexception As SqlException
             MessageBox.Show(SQLexception.Message, Me.Text)
@@ -190,7 +192,6 @@ Partial Public Class frmArchWin
             ' second error here.
             If SqlConnection1.State = ConnectionState.Open Then SqlConnection1.Close()
         End Try
-        dsArchUtilConfig1.AcceptChanges()
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
     End Sub
@@ -222,13 +223,14 @@ Partial Public Class frmArchWin
     End Sub
 
     ''' <summary>
-    ''' Pending edits disable Begin Archive until they are saved.
+    ''' Pending edits disable Begin Archive until they are saved. Before a configuration is loaded
+    ''' there is nothing to save, so Save stays disabled.
     ''' </summary>
     Private Sub SetConfigDataDirty()
 
         ' Edits made while the flag is raised come from the code, not the user, so they do not
         ' lock Begin Archive.
-        If Not bAllowFormUpdate Then
+        If Not bAllowFormUpdate And dsArchUtilConfig1.ArchUtilSrvConfig.Rows.Count > 0 Then
             'Enable Save Menu Item
             mnuSaveConfig.Enabled = True
             mnuSaveConfig.DefaultItem = True
@@ -398,14 +400,14 @@ Partial Public Class frmArchWin
         tbxLocalWorkFolder.Text = Trim((tbxLocalWorkFolder.Text))
         ' This keeps a trailing backslash so file names can be appended, e.g. "C:\Work" becomes
         ' "C:\Work\".
-        If Mid(tbxLocalWorkFolder.Text, Len(tbxLocalWorkFolder.Text), 1) <> "\" Then
+        If tbxLocalWorkFolder.Text <> "" AndAlso Mid(tbxLocalWorkFolder.Text, Len(tbxLocalWorkFolder.Text), 1) <> "\" Then
             tbxLocalWorkFolder.Text = tbxLocalWorkFolder.Text + "\"
         End If
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).LocalWorkingFolder = tbxLocalWorkFolder.Text
         tbxVSSShare.Text = Trim((tbxVSSShare.Text))
         ' "None - Script Only" is a sentinel compared literally below, so it must not gain a
         ' backslash.
-        If Mid(tbxVSSShare.Text, Len(tbxVSSShare.Text), 1) <> "\" And tbxVSSShare.Text <> "None - Script Only" Then
+        If tbxVSSShare.Text <> "" AndAlso Mid(tbxVSSShare.Text, Len(tbxVSSShare.Text), 1) <> "\" And tbxVSSShare.Text <> "None - Script Only" Then
             tbxVSSShare.Text = tbxVSSShare.Text + "\"
         End If
         If Not cmbxVSSShare.Items.Contains(tbxVSSShare.Text) Then
@@ -646,8 +648,8 @@ Partial Public Class frmArchWin
 
             ' The path up to the file name becomes the share, keeping the backslash, e.g.
             ' "D:\VSS\srcsafe.ini" gives "D:\VSS\".
-            If Mid(sPath, 1, InStr(sPath, "srcsafe.ini") - 1) <> tbxVSSShare.Text Then
-                Me.tbxVSSShare.Text = Mid(sPath, 1, InStr(sPath, "srcsafe.ini") - 1)
+            If Mid(sPath, 1, InStr(1, sPath, "srcsafe.ini", CompareMethod.Text) - 1) <> tbxVSSShare.Text Then
+                Me.tbxVSSShare.Text = Mid(sPath, 1, InStr(1, sPath, "srcsafe.ini", CompareMethod.Text) - 1)
                 If Not cmbxVSSShare.Items.Contains(tbxVSSShare.Text) Then
                     cmbxVSSShare.Items.Add(tbxVSSShare.Text)
                 End If
