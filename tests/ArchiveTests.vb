@@ -187,6 +187,7 @@ Public Class SqlErrorTests
         Dim sOutput As String = RunProgram("ArchCon.exe", "/SARCHSRV /Usa /Pwrong", sEventLog)
 
         Assert.Contains("(DBConfigSetDefault) SQL Error: 18456 Login failed for user 'sa'.", EventLogText(sEventLog))
-        Assert.EndsWith("Archive Complete", sOutput.Trim())
+        ' The run that failed is not reported as complete.
+        Assert.EndsWith("Login failed for user 'sa'.", sOutput.Trim())
     End Sub
 End Class
