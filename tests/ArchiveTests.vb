@@ -54,7 +54,10 @@ Public Class ArchiveTests
         Assert.Contains("exec sp_configure 'max server memory (MB)',2147483647", sConfigure)
         Assert.Contains("-- NOTE! when SQL Server next restarts max server memory (MB) will change to 1024", sConfigure)
         Assert.Contains("login mode                    Mixed", Text(Root("ServerConfiguration", "xp_loginconfig.txt")))
-        Assert.Contains("@locallogin = 'archuser', " & vbLf & vbTab & "@rmtuser = 'report'", Text(Root("LinkedServers", "REPORTSRV.LKS")))
+        ' Every login mapping of a linked server is scripted: the default one and archuser's.
+        Dim sLinked As String = Text(Root("LinkedServers", "REPORTSRV.LKS"))
+        Assert.Contains("@rmtsrvname = 'REPORTSRV', " & vbLf & vbTab & "@useself = True" & vbLf, sLinked)
+        Assert.Contains("@locallogin = 'archuser', " & vbLf & vbTab & "@rmtuser = 'report'", sLinked)
 
         Dim oConfig As New DataSet
         oConfig.ReadXml(Root("Archive.xml"))

@@ -56,6 +56,14 @@ Public Class CheckinTests
         Dim sOldTrigger As String = Path.Combine(NewFolder("old"), "dbo.trOld.TRG")
         File.WriteAllText(sOldTrigger, "-- Trigger: trOld")
         Item("Sales/Triggers").Add(sOldTrigger)
+        ' A file of an older archive in a project whose folder is left with no files, as Sales is
+        ' once its CreateDB script is switched off.
+        Dim sOldNotes As String = Path.Combine(NewFolder("old"), "Notes.sql")
+        File.WriteAllText(sOldNotes, "-- Notes")
+        Item("Sales").Add(sOldNotes)
+        Dim oConfig As XDocument = XDocument.Load(mServer.FilePath)
+        StandInServer.AdminTable(oConfig, "ArchUtilDBConfig").Elements("Row").Single(Function(r) CStr(r.@DatabaseName) = "Sales").SetAttributeValue("IncludeDBScript", "0")
+        oConfig.Save(mServer.FilePath)
 
         Dim oView As XElement = Nothing
         EditServer(Sub(oSales)
@@ -69,6 +77,8 @@ Public Class CheckinTests
         Assert.Contains("Change dbo.usp_GetCustomer.PRC", Changes())
         Assert.Contains("Delete dbo.vCustomers.VIW", Changes())
         Assert.True(Item("Sales/Triggers/trOld.TRG", True).Deleted)
+        Assert.True(Item("Sales/Notes.sql", True).Deleted)
+        Assert.False(Item("Sales/CreateDB_Sales.DB").Deleted)
         ' The view's trigger went with it; the table's trigger beside it stays, on disk and in
         ' SourceSafe, and the emptied Views folder is no error.
         Assert.True(Item("Sales/Triggers/trvCustomersInsert.TRG", True).Deleted)

@@ -114,8 +114,9 @@ Public Class CArchive
 
             End If
         Finally
-            ' The component is disposed after every call, whether the run finished, was refused or
-            ' threw.
+            ' The archive log is closed and the component disposed after every call, whether the
+            ' run finished, was refused or threw.
+            If Not gstrmArchiveLog Is Nothing Then gstrmArchiveLog.Close()
             Dispose()
         End Try
 

@@ -231,6 +231,7 @@ ErrorHandler:
 					' do not add or check in this log file during the check in process. It is added at the end of the procedure.
                         bIsSourceSafe = True
                     Else
+                        bIsSourceSafe = False
                         For Each sFile In System.IO.Directory.GetFiles(sDirectory)
                             sFileOrFolder = Path.GetFileName(sFile)
                             If gbCancelRequested Then
@@ -363,7 +364,8 @@ ErrorHandler:
 					On Error GoTo ErrorHandler
 					Call AddSubProject(oProject, sFolder, iLevel)
 				Case Else
-					GoTo ErrorHandler
+					On Error GoTo ErrorHandler
+					Err.Raise(ErrorNumber)
 			End Select
 			
 		Next sFolder
@@ -386,7 +388,8 @@ ErrorHandler:
                         On Error GoTo ErrorHandler
                         Call AddFile(oProject, sFile, iLevel)
                     Case Else
-                        GoTo ErrorHandler
+                        On Error GoTo ErrorHandler
+                        Err.Raise(ErrorNumber)
                 End Select
 			End If
 		Next sFile

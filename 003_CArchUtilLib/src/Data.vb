@@ -184,6 +184,7 @@ Module Data
                 MessageBox.Show("(SaveConfigToXMLFile) General Error: " & mex.Message, "Pat Sample's DDL Archive Utility")
             End If
             ArchiveLogEvent("(SaveConfigToXMLFile) General Error: " & mex.Message & vbCrLf & mex.StackTrace)
+            If Not gfilInput Is Nothing Then gfilInput.Close()
         End Try
 
     End Function
@@ -305,6 +306,8 @@ Module Data
 			End If
 			ArchiveLogEvent("(LogChangeToTable) SQL Error while logging " & CheckInAction & " action of " & CStr(VSSItem.Spec) & vbCrLf & CStr(sex.Number) & " " & sex.Message)
 
+		Finally
+			sqlConn.Close()
 		End Try
 
 	End Function
@@ -342,6 +345,8 @@ Module Data
                 MessageBox.Show("(DBConfigSetDefault) SQL Error: " & CStr(sex.Number) & " " & sex.Message, "Pat Sample's DDL Archive Utility")
             End If
             ArchiveLogEvent("(DBConfigSetDefault) SQL Error: " & CStr(sex.Number) & " " & sex.Message)
+        Finally
+            sqlConn.Close()
         End Try
     End Sub
 

@@ -148,6 +148,7 @@ Module Log
             xEventLog.WriteEntry("Unexpected application state (" & sSubSource & ")" & vbCrLf & _
                 "SQLServer: " & gsSelectedSQLServer & vbCrLf & _
                 sMessage, EventLogEntryType.Error, 100)
+            xEventLog.Dispose()
         End If
 
     End Function

@@ -388,6 +388,7 @@ TrapError:
   End Function
 
   Public Function ScriptRoles() As Boolean
+    On Error GoTo TrapError
     iScriptType = CType(5, SQLDMO.SQLDMO_SCRIPT_TYPE)
     iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
     sWorkingFolder = gsWorkingFolderRoot & "\" & oDatabase.Name & "\Roles\"
@@ -846,7 +847,7 @@ TrapError:
     Exit Function
 TrapError:
     ArchiveLogEvent("(" & Err.Number & ") " & vbCrLf & Err.Description)
-    ArchiveLogEvent("(ScriptAlerts) error scripting Alert " & oAlert.Name)
+    ArchiveLogEvent("(ScriptAlerts) error scripting Alert " & If(oAlert Is Nothing, "", oAlert.Name))
     Resume Next
   End Function
 
@@ -1138,10 +1139,10 @@ TrapError:
             End If
 
           End If
+          ' Each mapping's statement is written as it is built.
+          strmTextWriter.Write(sremotelogin)
         Next
 
-        ' sremotelogin holds the text built by the loop above when it is written here.
-        strmTextWriter.Write(sremotelogin)
         strmTextWriter.WriteLine()
         strmTextWriter.WriteLine("GO")
         strmTextWriter.WriteLine()
@@ -1241,7 +1242,7 @@ TrapError:
     Exit Function
 TrapError:
     ArchiveLogEvent("(" & Err.Number & ") " & vbCrLf & Err.Description)
-    ArchiveLogEvent("(ScriptOperators) error scripting Operator " & oOperator.Name)
+    ArchiveLogEvent("(ScriptOperators) error scripting Operator " & If(oOperator Is Nothing, "", oOperator.Name))
     Resume Next
   End Function
 
@@ -1273,6 +1274,7 @@ TrapError:
     strmTextWriter.WriteLine("-- " & gsLicensedCompany)
     strmTextWriter.WriteLine()
     If gbCancelRequested = True Then
+      strmTextWriter.Close()
       Exit Function
     End If
     With goSQLServer
@@ -1319,6 +1321,7 @@ TrapError:
     strmTextWriter.WriteLine("-- " & gsLicensedCompany)
     strmTextWriter.WriteLine()
     If gbCancelRequested = True Then
+      strmTextWriter.Close()
       Exit Function
     End If
     strmTextWriter.WriteLine("Server Attributes for " & goSQLServer.Name)
@@ -1368,6 +1371,7 @@ TrapError:
     strmTextWriter.WriteLine("-- " & gsLicensedCompany)
     strmTextWriter.WriteLine()
     If gbCancelRequested = True Then
+      strmTextWriter.Close()
       Exit Function
     End If
 
@@ -1412,6 +1416,7 @@ TrapError:
     strmTextWriter.WriteLine("-- " & gsLicensedCompany)
     strmTextWriter.WriteLine()
     If gbCancelRequested = True Then
+      strmTextWriter.Close()
       Exit Function
     End If
     strmTextWriter.WriteLine()
@@ -1433,6 +1438,7 @@ TrapError:
     strmTextWriter.WriteLine("-- " & gsLicensedCompany)
     strmTextWriter.WriteLine()
     If gbCancelRequested = True Then
+      strmTextWriter.Close()
       Exit Function
     End If
     strmTextWriter.WriteLine()
@@ -1483,6 +1489,7 @@ TrapError:
       strmTextWriter.WriteLine("-- " & gsLicensedCompany)
       strmTextWriter.WriteLine()
       If gbCancelRequested = True Then
+        strmTextWriter.Close()
         Exit Function
       End If
 
@@ -1491,6 +1498,7 @@ TrapError:
 
       For Each oConfigValue In .Configuration.ConfigValues
         If gbCancelRequested = True Then
+          strmTextWriter.Close()
           Exit Function
         End If
         ' The running value is scripted. Where the stored current value differs, a note tells
