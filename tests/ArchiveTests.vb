@@ -119,11 +119,19 @@ Public Class ArchiveTests
             Dim asDefined = Regex.Matches(sScript, "^Private Sub (Add\w+)", RegexOptions.Multiline).Cast(Of Match)().Select(Function(m) m.Groups(1).Value).OrderBy(Function(s) s).ToList()
             Assert.NotEmpty(asDefined)
             Assert.Equal(asDefined, asCalled)
+            ' VBScript takes no typed Dim and no name declared twice in one sub.
+            Assert.DoesNotMatch("(?m)^\s*Dim \w+ As ", sScript)
+            For Each oSub As Match In Regex.Matches(sScript, "^Private Sub .*?^End Sub", RegexOptions.Singleline Or RegexOptions.Multiline)
+                Dim asDims = Regex.Matches(oSub.Value, "^\s*Dim (\w+)", RegexOptions.Multiline).Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+                Assert.Equal(asDims.Distinct(), asDims)
+            Next
         Next
         Dim sLocal As String = Text(Root("DTSPackagesLocal", "Load Customers.VBS"))
         Assert.Contains("oConnection.Password = InputBox(""Enter password for user 'crm'""", sLocal)
         Assert.Contains(".SourcePassword = InputBox(""Enter password for user 'crmftp'""", sLocal)
         Assert.Contains("Set oTransProps = oTransformation.TransformServerProperties", sLocal)
+        ' A task's lookups once, whatever its number of transformations.
+        Assert.Single(Regex.Matches(sLocal, "Lookups\.New \(""CustomerLookup""\)"))
         ' Non-default OLE DB properties are scripted; a default one (Mode) is not.
         Assert.Contains("oConnection.ConnectionProperties(""Data Source"").Value = ""D:\Export\customers.txt""", sLocal)
         Assert.Contains("oConnection.ConnectionProperties(""Row Delimiter"").Value = ""/r/n""", sLocal)
@@ -132,7 +140,12 @@ Public Class ArchiveTests
         Assert.Matches("(?m)^\s*SQLPassword = InputBox\(""Enter password for SQL Login 'sa' on server 'ARCHSRV' to save package 'Load Customers'""\)\r?$", sLocal)
         Assert.Contains("goPackage.SaveToSQLServer ""ARCHSRV"", ""sa"", SQLPassword, 0", sLocal)
         Assert.DoesNotContain("(ScriptConnectionProperty)", Text(Root("Archive.log")))
-        Assert.Contains("DynamicProperties Assignments not scriptable", Text(Root("DTSPackagesRepository", "Export Orders.VBS")))
+        Dim sRepository As String = Text(Root("DTSPackagesRepository", "Export Orders.VBS"))
+        Assert.Single(Regex.Matches(sRepository, "InsertQueryColumns\.New\(""OrderID"""))
+        Assert.Contains("oCustomTask1.SourceCommandProperties(2) = vbCrLf", sRepository)
+        Assert.Contains("oCustomTask1.DestinationCommandProperties(34) = 30", sRepository)
+        Assert.Matches("Set oDynamicPropertiesTask = oTask\.CustomTask\n\s*oDynamicPropertiesTask\.Name = ""Set Paths Task""", sRepository)
+        Assert.Contains("' DynamicProperties Assignments not scriptable", sRepository)
     End Sub
 
     <Fact>

@@ -404,9 +404,8 @@ Friend Class cScriptDTSPackages
                     End If
 
                     If InStr(LCase(oTask.CustomTaskID), "ftptask") > 0 Then
-                        oFTPTask = oTask
+                        oFTPTask = oTask.CustomTask
                         ScriptFTPSiteLogin(oFTPTask, strPackageName, newTaskRef, 1)
-                        oTask = oFTPTask
                         Scriptout("")
                     End If
                     If InStr(LCase(oTask.CustomTaskID), "dynamicproperties") > 0 Then
@@ -462,11 +461,12 @@ Friend Class cScriptDTSPackages
             Scriptout("")
             Scriptout("Dim oDynamicPropertiesTask 'As DTSCustTasks.DynamicPropertiesTask", 1)
             Scriptout("Dim oDynamicPropertiesTaskAssignments 'As DTSCustTasks.DynamicPropertiesTaskAssignments", 1)
-            Scriptout("Dim oDynamicPropertiesTaskAssignment As DTSCustTasks.DynamicPropertiesTaskAssignment", 1)
+            Scriptout("Dim oDynamicPropertiesTaskAssignment 'As DTSCustTasks.DynamicPropertiesTaskAssignment", 1)
             Scriptout("")
-            Scriptout("oDynamicPropertiesTask.Name = " & oTask.Name, 1)
-            Scriptout("oDynamicPropertiesTask.Description = " & oTask.Description, 1)
-            Scriptout("DynamicProperties Assignments not scriptable wih this version of the DDL Archive Utility", 1)
+            Scriptout("Set oDynamicPropertiesTask = oTask.CustomTask", 1)
+            ScriptStringValue("oDynamicPropertiesTask.Name", oTask.Name, strPackageName, 1)
+            ScriptStringValue("oDynamicPropertiesTask.Description", oTask.Description, strPackageName, 1)
+            Scriptout("' DynamicProperties Assignments not scriptable wih this version of the DDL Archive Utility", 1)
             Scriptout("Set oTask.CustomTask = oDynamicPropertiesTask", 1)
             Scriptout("")
 
@@ -493,12 +493,14 @@ Friend Class cScriptDTSPackages
         Try
             'scripting transformations
             strActivity = "scripting transformations"
+            ' Declared once for the whole sub; VBScript refuses a name declared twice.
+            Scriptout("")
+            Scriptout("Dim oTransformation 'As DTS.Transformation", 1)
+            Scriptout("Dim oColumn 'As DTS.Column", 1)
+            Scriptout("Dim oTransProps 'As DTS.TransProps", 1)
+            Scriptout("")
             For Each oTransformation In oPumpTask.Transformations
                 strActivity = "scripting transformation " & oTransformation.Name
-                Scriptout("")
-                Scriptout("Dim oTransformation 'As DTS.Transformation", 1)
-                Scriptout("Dim oColumn 'As DTS.Column", 1)
-                Scriptout("")
                 ' The transformation is created from its TransformServerID, so the same transform
                 ' type is rebuilt.
                 Scriptout("Set oTransformation = " & strTaskName & ".Transformations.New(""" & oTransformation.TransformServerID & """)", 1)
@@ -508,25 +510,6 @@ Friend Class cScriptDTSPackages
 
                 ScriptColumns(oTransformation.SourceColumns, "oTransformation.SourceColumns", strPackageName)
                 ScriptColumns(oTransformation.DestinationColumns, "oTransformation.DestinationColumns", strPackageName)
-
-                'script lookups
-                strActivity = "scripting lookups"
-                If oPumpTask.Lookups.Count > 0 Then
-                    Scriptout("Dim oLookup 'AS DTS.LookUp", 1)
-                    For Each oLookup In oPumpTask.Lookups
-                        strActivity = "scriping lookup " & CStr(nLookup)
-
-                        Scriptout("")
-                        Scriptout("Set oLookup = CreateObject(""DTS.Lookup"")", 1)
-                        Scriptout("set oLookup = " & strTaskName & ".Lookups.New (""" & oLookup.Name & """)", 1)
-                        For Each oProperty In oLookup.Properties
-                            ScriptProperty(oProperty, "oLookup", strPackageName, 1)
-                        Next oProperty
-                        Scriptout("" & strTaskName & ".Lookups.Add oLookup", 1)
-                        Scriptout("Set oLookup = Nothing", 1)
-                        Scriptout("")
-                    Next oLookup
-                End If
 
                 'script the transform server
                 Dim Found As Short
@@ -538,7 +521,6 @@ Friend Class cScriptDTSPackages
                     strActivity = "scriping Transform Server"
                     oTransProps = oTransformation.TransformServerProperties
                     If Found Then
-                        Scriptout("Dim oTransProps 'As DTS.TransProps", 1)
                         Scriptout("")
                         Scriptout("Set oTransProps = oTransformation.TransformServerProperties", 1)
                         For Each oProperty In oTransProps
@@ -558,6 +540,24 @@ Friend Class cScriptDTSPackages
                 Scriptout("")
                 oTransformation = Nothing
             Next oTransformation
+            'script lookups
+            strActivity = "scripting lookups"
+            If oPumpTask.Lookups.Count > 0 Then
+                Scriptout("Dim oLookup 'AS DTS.LookUp", 1)
+                For Each oLookup In oPumpTask.Lookups
+                    strActivity = "scriping lookup " & CStr(nLookup)
+
+                    Scriptout("")
+                    Scriptout("Set oLookup = CreateObject(""DTS.Lookup"")", 1)
+                    Scriptout("set oLookup = " & strTaskName & ".Lookups.New (""" & oLookup.Name & """)", 1)
+                    For Each oProperty In oLookup.Properties
+                        ScriptProperty(oProperty, "oLookup", strPackageName, 1)
+                    Next oProperty
+                    Scriptout("" & strTaskName & ".Lookups.Add oLookup", 1)
+                    Scriptout("Set oLookup = Nothing", 1)
+                    Scriptout("")
+                Next oLookup
+            End If
         Catch ex As Exception
             Log.ArchiveLogEvent("ScriptPump Error " & strActivity & _
                 " of pump task " & strTaskName & _
@@ -582,13 +582,14 @@ Friend Class cScriptDTSPackages
         Try
             'scripting transformations
             strActivity = "scripting transformations"
+            Scriptout("")
+            Scriptout("Dim oTransformation 'As DTS.Transformation", 1)
+            Scriptout("Dim oColumn 'As DTS.Column", 1)
+            Scriptout("Dim oTransProps 'As DTS.TransProps", 1)
+            Scriptout("")
             For Each oTransformation In oDDQTask.Transformations
                 strActivity = "scripting transformation " & oTransformation.Name
 
-                Scriptout("")
-                Scriptout("Dim oTransformation 'As DTS.Transformation", 1)
-                Scriptout("Dim oColumn 'As DTS.Column", 1)
-                Scriptout("")
                 Scriptout("Set oTransformation = " & strTaskName & ".Transformations.New(""" & oTransformation.TransformServerID & """)", 1)
 
                 For Each oProperty In oTransformation.Properties
@@ -598,31 +599,6 @@ Friend Class cScriptDTSPackages
                 ScriptColumns(oTransformation.SourceColumns, "oTransformation.SourceColumns", strPackageName)
                 ScriptColumns(oTransformation.DestinationColumns, "oTransformation.DestinationColumns", strPackageName)
 
-                'The following four property collections (of the DDQTask, not the transform)
-                ScriptColumns(oDDQTask.DeleteQueryColumns, strTaskName & ".DeleteQueryColumns", strPackageName)
-                ScriptColumns(oDDQTask.InsertQueryColumns, strTaskName & ".InsertQueryColumns", strPackageName)
-                ScriptColumns(oDDQTask.UpdateQueryColumns, strTaskName & ".UpdateQueryColumns", strPackageName)
-                ScriptColumns(oDDQTask.UserQueryColumns, strTaskName & ".UserQueryColumns", strPackageName)
-
-                'script lookups
-                strActivity = "scriping lookups"
-                If oDDQTask.Lookups.Count > 0 Then
-                    Scriptout("Dim oLookup 'AS DTS.LookUp", 1)
-                    For Each oLookup In oDDQTask.Lookups
-                        strActivity = "scriping lookup " & CStr(nLookup)
-
-                        Scriptout("")
-                        Scriptout("Set oLookup = CreateObject(""DTS.Lookup"")", 1)
-                        Scriptout("set oLookup = " & strTaskName & ".Lookups.New (""" & oLookup.Name & """)", 1)
-                        For Each oProperty In oLookup.Properties
-                            ScriptProperty(oProperty, "oLookup", strPackageName, 1)
-                        Next oProperty
-                        Scriptout("" & strTaskName & ".Lookups.Add oLookup", 1)
-                        Scriptout("Set oLookup = Nothing", 1)
-                        Scriptout("")
-                    Next oLookup
-                End If
-
                 'script the transform server
                 Dim Found As Short
 
@@ -631,7 +607,6 @@ Friend Class cScriptDTSPackages
                     strActivity = "scriping Transform Server"
                     oTransProps = oTransformation.TransformServerProperties
                     If Found Then
-                        Scriptout("Dim oTransProps 'As DTS.TransProps", 1)
                         Scriptout("")
                         Scriptout("Set oTransProps = oTransformation.TransformServerProperties", 1)
                         For Each oProperty In oTransProps
@@ -649,17 +624,41 @@ Friend Class cScriptDTSPackages
                 oTransformation = Nothing
                 oTransformation = Nothing
             Next oTransformation
+            'The following four property collections (of the DDQTask, not the transform)
+            ScriptColumns(oDDQTask.DeleteQueryColumns, strTaskName & ".DeleteQueryColumns", strPackageName)
+            ScriptColumns(oDDQTask.InsertQueryColumns, strTaskName & ".InsertQueryColumns", strPackageName)
+            ScriptColumns(oDDQTask.UpdateQueryColumns, strTaskName & ".UpdateQueryColumns", strPackageName)
+            ScriptColumns(oDDQTask.UserQueryColumns, strTaskName & ".UserQueryColumns", strPackageName)
+
+            'script lookups
+            strActivity = "scriping lookups"
+            If oDDQTask.Lookups.Count > 0 Then
+                Scriptout("Dim oLookup 'AS DTS.LookUp", 1)
+                For Each oLookup In oDDQTask.Lookups
+                    strActivity = "scriping lookup " & CStr(nLookup)
+
+                    Scriptout("")
+                    Scriptout("Set oLookup = CreateObject(""DTS.Lookup"")", 1)
+                    Scriptout("set oLookup = " & strTaskName & ".Lookups.New (""" & oLookup.Name & """)", 1)
+                    For Each oProperty In oLookup.Properties
+                        ScriptProperty(oProperty, "oLookup", strPackageName, 1)
+                    Next oProperty
+                    Scriptout("" & strTaskName & ".Lookups.Add oLookup", 1)
+                    Scriptout("Set oLookup = Nothing", 1)
+                    Scriptout("")
+                Next oLookup
+            End If
 
             'Script DDQTask SourceCommandProperties collection
             strActivity = "scripting SourceCommandProperties"
             If oDDQTask.SourceCommandProperties.Count > 0 Then
                 For Each oOleDBProperty In oDDQTask.SourceCommandProperties
-                    ' Only non-empty values are written. String values are quoted without doubling
-                    ' inner quotes; other values are written as they are. PropertyID is used as
-                    ' the index.
-                    If oOleDBProperty.Value <> "" Then
+                    ' Only non-empty values are written. String values are written as VBScript
+                    ' literals, quotes doubled and line breaks as vbCrLf; other values are written
+                    ' as they are. PropertyID is used as the index.
+                    If CStr(oOleDBProperty.Value) <> "" Then
                         If VarType(oOleDBProperty.Value) = VariantType.String Then
-                            Scriptout("" & strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = """ & oOleDBProperty.Value & """", 1)
+                            ScriptStringValue("" & strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ")", oOleDBProperty.Value, strPackageName, 1)
                         Else
                             Scriptout("" & strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = " & oOleDBProperty.Value, 1)
                         End If
@@ -672,9 +671,9 @@ Friend Class cScriptDTSPackages
             strActivity = "scripting DestinationCommandProperties" & oDDQTask.Name
             If oDDQTask.DestinationCommandProperties.Count > 0 Then
                 For Each oOleDBProperty In oDDQTask.DestinationCommandProperties
-                    If oOleDBProperty.Value <> "" Then
+                    If CStr(oOleDBProperty.Value) <> "" Then
                         If VarType(oOleDBProperty.Value) = VariantType.String Then
-                            Scriptout("" & strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = """ & oOleDBProperty.Value & """", 1)
+                            ScriptStringValue("" & strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ")", oOleDBProperty.Value, strPackageName, 1)
                         Else
                             Scriptout("" & strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = " & oOleDBProperty.Value, 1)
                         End If

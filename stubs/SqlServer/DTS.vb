@@ -55,7 +55,6 @@ Namespace DTS
 
         Friend Shared Function Make(ByVal e As XElement) As T
             Dim oType As Type = GetType(T)
-            If oType Is GetType(Task) AndAlso CStr(e.Attribute("CustomTaskID")).ToLowerInvariant().Contains("ftptask") Then oType = GetType(DTSCustTasks.DTSFTPTask)
             Return CType(Activator.CreateInstance(oType, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, New Object() {e}, Nothing), T)
         End Function
 
@@ -245,6 +244,7 @@ Namespace DTS
                 If sID.Contains("datapump") Then Return New DataPumpTask2(X)
                 If sID.Contains("datadrivenquery") Then Return New DataDrivenQueryTask2(X)
                 If sID.Contains("dynamicproperties") Then Return New DTSCustTasks.DynamicPropertiesTask(X)
+                If sID.Contains("ftptask") Then Return New DTSCustTasks.DTSFTPTask(X)
                 Return Me
             End Get
         End Property
@@ -478,7 +478,7 @@ End Namespace
 Namespace DTSCustTasks
 
     Public Class DTSFTPTask
-        Inherits DTS.Task
+        Inherits DTS.DtsObject
         Friend Sub New(ByVal oElement As XElement)
             MyBase.New(oElement)
         End Sub
