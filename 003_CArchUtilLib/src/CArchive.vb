@@ -106,10 +106,6 @@ Public Class CArchive
 
                     End If
 
-                    ' The log is closed whenever ArchiveOpen succeeded, whether the licence check
-                    ' passed or not.
-                    gstrmArchiveLog.Close()
-
                 End If
 
             End If

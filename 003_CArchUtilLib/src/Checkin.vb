@@ -237,7 +237,6 @@ ErrorHandler:
                             If gbCancelRequested Then
                                 Exit Function
                             End If
-                            bIsSourceSafe = False
                             If oItem.Name = sFileOrFolder Then
                                 ' is file also a SourceSafe item?
                                 bIsSourceSafe = True

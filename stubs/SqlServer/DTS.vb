@@ -54,8 +54,7 @@ Namespace DTS
         End Sub
 
         Friend Shared Function Make(ByVal e As XElement) As T
-            Dim oType As Type = GetType(T)
-            Return CType(Activator.CreateInstance(oType, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, New Object() {e}, Nothing), T)
+            Return CType(Activator.CreateInstance(GetType(T), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, New Object() {e}, Nothing), T)
         End Function
 
         Public ReadOnly Property Count() As Integer
