@@ -5,7 +5,6 @@ Imports CArchUtilLib
 
 Module Module1
     Private WithEvents mArchive As New CArchive
-    Private mblnCancel As Boolean
     Private sUsage As String = "usage: [path]\ArchCon /S[Server] [/E | /U[SQLLogin] /P[password]]"
 
     Public Sub Main()

@@ -81,7 +81,6 @@ Partial Public Class frmArchWin
     Private Sub DMOLoadScript()
         Dim sync As New SQLDMO.SQLServer2Class
         Dim sLoc As String
-        Dim sSQL As String
 
         Try
             sLoc = "instArchUtil.sql"

@@ -23,7 +23,6 @@ Module Data
         If giExecutionMode = 1 Then _
             Data.DBConfigSetDefault()
 
-        Dim gfilInput As FileStream
         Dim dtbASD As DataTable
         Dim drowASD As DataRow
         Dim adapterXML As SqlXmlAdapter
@@ -236,8 +235,6 @@ Module Data
 			sqlConn = New SqlConnection
 			LogChangeToTable = False
 
-			sqlConn = New SqlConnection
-
 			If gbSQLUseTrusted = True Then
 				sqlConn.ConnectionString = "Integrated Security=SSPI;initial catalog=admin;data source=" & gsSelectedSQLServer & ";Connect Timeout=30"
 			Else
@@ -319,11 +316,8 @@ Module Data
     Friend Sub DBConfigSetDefault()
         Dim sqlConn As New SqlConnection
         Dim sqlComm As SqlCommand
-        Dim sqlParam As SqlParameter
 
         Try
-            sqlConn = New SqlConnection
-
             If gbSQLUseTrusted = True Then
                 sqlConn.ConnectionString = "Integrated Security=SSPI;initial catalog=admin;data source=" & gsSelectedSQLServer & ";Connect Timeout=30"
             Else

@@ -1298,7 +1298,6 @@ TrapError:
               oProperty.Name <> "Isdiskadmin" And oProperty.Name <> "Isprocessadmin" And _
               oProperty.Name <> "Issecurityadmin" And oProperty.Name <> "Isserveradmin" And _
               oProperty.Name <> "Password" And oProperty.Name <> "TrueLogin" And _
-              oProperty.Name <> "Password" And oProperty.Name <> "TrueLogin" And _
               oProperty.Name <> "UserData" And oProperty.Name <> "UserProfile" Then
                 strmTextWriter.WriteLine(oProperty.Name & " = " & oProperty.Value)
               End If

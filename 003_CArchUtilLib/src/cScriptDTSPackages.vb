@@ -10,7 +10,6 @@ Imports DTSCustTasks
 Friend Class cScriptDTSPackages
     Inherits System.ComponentModel.Component
 
-    Private iTrusted As Short
     ''' <summary>
     ''' A single double-quote character.
     ''' </summary>
@@ -74,7 +73,6 @@ Friend Class cScriptDTSPackages
         Dim iTrusted As Short
 
         'PKG/Task activity progress info
-        Dim oPrecConstraint As DTS.PrecedenceConstraint
         Dim oStep As DTS.Step2
         Dim oTask As DTS.Task
         Dim oGlobal As DTS.GlobalVariable2
@@ -89,9 +87,6 @@ Friend Class cScriptDTSPackages
         Dim oDDQTask As DTS.DataDrivenQueryTask2
         Dim oFTPTask As DTSCustTasks.DTSFTPTask
 
-        'Misc
-        Dim sObjectName As String
-
         Try
             strPackageName = oPackage.Name
 
@@ -104,7 +99,6 @@ Friend Class cScriptDTSPackages
                 iTrusted = 0
             End If
 
-            strActivity = "initializing script file"
             strActivity = "scripting main function"
             Scriptout("'*******************************************************************************")
             Scriptout("' DTS Package Name: " & oPackage.Name)
@@ -512,27 +506,22 @@ Friend Class cScriptDTSPackages
                 ScriptColumns(oTransformation.DestinationColumns, "oTransformation.DestinationColumns", strPackageName)
 
                 'script the transform server
-                Dim Found As Short
-
-                Found = True
                 ' Transform server properties are scripted for every transformation except
                 ' DataPumpTransformCopy. InStr here is case-sensitive.
                 If InStr(oTransformation.TransformServerID, "DataPumpTransformCopy") = 0 Then
                     strActivity = "scriping Transform Server"
                     oTransProps = oTransformation.TransformServerProperties
-                    If Found Then
-                        Scriptout("")
-                        Scriptout("Set oTransProps = oTransformation.TransformServerProperties", 1)
-                        For Each oProperty In oTransProps
-                            ' The indexed expression is passed as the object name so that
-                            ' ScriptProperty writes oTransProps("Name") = value instead of
-                            ' appending .Name.
-                            ScriptProperty(oProperty, "oTransProps(""" & oProperty.Name & """)", "1", 0)
-                        Next
-                        oTransProps = Nothing
-                        Scriptout("Set oTransProps = Nothing", 1)
-                        Scriptout("")
-                    End If
+                    Scriptout("")
+                    Scriptout("Set oTransProps = oTransformation.TransformServerProperties", 1)
+                    For Each oProperty In oTransProps
+                        ' The indexed expression is passed as the object name so that
+                        ' ScriptProperty writes oTransProps("Name") = value instead of
+                        ' appending .Name.
+                        ScriptProperty(oProperty, "oTransProps(""" & oProperty.Name & """)", "1", 0)
+                    Next
+                    oTransProps = Nothing
+                    Scriptout("Set oTransProps = Nothing", 1)
+                    Scriptout("")
                 End If
 
                 Scriptout("" & strTaskName & ".Transformations.Add oTransformation", 1)
@@ -600,28 +589,22 @@ Friend Class cScriptDTSPackages
                 ScriptColumns(oTransformation.DestinationColumns, "oTransformation.DestinationColumns", strPackageName)
 
                 'script the transform server
-                Dim Found As Short
-
-                Found = True
                 If InStr(oTransformation.TransformServerID, "DataPumpTransformCopy") = 0 Then
                     strActivity = "scriping Transform Server"
                     oTransProps = oTransformation.TransformServerProperties
-                    If Found Then
-                        Scriptout("")
-                        Scriptout("Set oTransProps = oTransformation.TransformServerProperties", 1)
-                        For Each oProperty In oTransProps
-                            ScriptProperty(oProperty, "oTransProps(""" & oProperty.Name & """)", "1", 0)
-                        Next
-                        oTransProps = Nothing
-                        Scriptout("Set oTransProps = Nothing", 1)
-                        Scriptout("")
-                    End If
+                    Scriptout("")
+                    Scriptout("Set oTransProps = oTransformation.TransformServerProperties", 1)
+                    For Each oProperty In oTransProps
+                        ScriptProperty(oProperty, "oTransProps(""" & oProperty.Name & """)", "1", 0)
+                    Next
+                    oTransProps = Nothing
+                    Scriptout("Set oTransProps = Nothing", 1)
+                    Scriptout("")
                 End If
 
                 Scriptout("" & strTaskName & ".Transformations.Add oTransformation", 1)
                 Scriptout("set oTransformation = Nothing", 1)
                 Scriptout("")
-                oTransformation = Nothing
                 oTransformation = Nothing
             Next oTransformation
             'The following four property collections (of the DDQTask, not the transform)
@@ -719,7 +702,6 @@ Friend Class cScriptDTSPackages
         'Scripts out a general dts property
         'if the objectname holds (...) drop the property name
 
-        Dim nPos As Integer
         Dim strPropName As String
 
         Try
@@ -786,7 +768,6 @@ Friend Class cScriptDTSPackages
     ''' </summary>
     Public Sub ScriptConnectionProperty(ByRef oProperty As DTS.OleDBProperty, ByRef strObjectName As String, ByRef strPackagename As String, Optional ByRef nIndent As Short = 0)
         Dim strPropName As String
-        Dim nPos As Integer
 
         Try
             If oProperty.Properties.Item("IsDefaultValue").Value = False Then

@@ -32,7 +32,6 @@ Namespace SqlServerStandIn
                     oSession.Run()
                 End Using
             Catch ex As IOException
-            Catch ex As EndOfStreamException
             End Try
         End Sub
 
