@@ -51,9 +51,9 @@ Module Module1
                 blnTrusted = True
                 blnOK = True
 
-                iParam = 1I
+                iParam = 1
 
-                For iCount = 1I To CShort(UBound(aCmd))
+                For iCount = 1 To CShort(UBound(aCmd))
                     sParam = aCmd(iCount)
                     If UCase(Left(sParam, 1)) = "S" Then
                         sSrvr = Trim(Mid(sParam, 2))

@@ -394,16 +394,16 @@ Partial Public Class frmArchWin
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).LicensedUser = Trim(tbxLicensedUser.Text)
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).LicenseCode = Trim(tbxLicenseCode.Text)
         tbxSQLServer.Text = Trim(UCase(tbxSQLServer.Text))
-        tbxSQLLoginName.Text = Trim((tbxSQLLoginName.Text))
-        tbxSQLPassword.Text = Trim((tbxSQLPassword.Text))
-        tbxLocalWorkFolder.Text = Trim((tbxLocalWorkFolder.Text))
+        tbxSQLLoginName.Text = Trim(tbxSQLLoginName.Text)
+        tbxSQLPassword.Text = Trim(tbxSQLPassword.Text)
+        tbxLocalWorkFolder.Text = Trim(tbxLocalWorkFolder.Text)
         ' This keeps a trailing backslash so file names can be appended, e.g. "C:\Work" becomes
         ' "C:\Work\".
         If tbxLocalWorkFolder.Text <> "" AndAlso Mid(tbxLocalWorkFolder.Text, Len(tbxLocalWorkFolder.Text), 1) <> "\" Then
             tbxLocalWorkFolder.Text = tbxLocalWorkFolder.Text + "\"
         End If
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).LocalWorkingFolder = tbxLocalWorkFolder.Text
-        tbxVSSShare.Text = Trim((tbxVSSShare.Text))
+        tbxVSSShare.Text = Trim(tbxVSSShare.Text)
         ' "None - Script Only" is a sentinel compared literally below, so it must not gain a
         ' backslash.
         If tbxVSSShare.Text <> "" AndAlso Mid(tbxVSSShare.Text, Len(tbxVSSShare.Text), 1) <> "\" And tbxVSSShare.Text <> "None - Script Only" Then
@@ -413,9 +413,9 @@ Partial Public Class frmArchWin
             cmbxVSSShare.Items.Add(tbxVSSShare.Text)
         End If
         dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSShare = tbxVSSShare.Text
-        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSRootProject = Trim((tbxVSSRoot.Text))
-        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSUserName = Trim((tbxVSSUserName.Text))
-        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSPassword = Trim((tbxVSSPassword.Text))
+        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSRootProject = Trim(tbxVSSRoot.Text)
+        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSUserName = Trim(tbxVSSUserName.Text)
+        dsArchUtilConfig1.ArchUtilSrvConfig.Item(0).VSSPassword = Trim(tbxVSSPassword.Text)
 
         ' The second index is a position in DataGridTableSrvConfig's column list, so reordering
         ' the columns in the designer changes which flag each line reads.
@@ -482,7 +482,6 @@ Partial Public Class frmArchWin
                     Catch eException As Exception
                         MessageBox.Show("Error Opening SourceSafe Project" & vbCrLf & eException.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
-                    Finally
                     End Try
                     UpdateCfg()
                 Else
@@ -639,7 +638,7 @@ Partial Public Class frmArchWin
     End Sub
 
     Private Sub btnGetVSSShare_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGetVSSShare.Click
-        Dim sPath As Object
+        Dim sPath As String
         stsActionComplete.Text = "Opening File System Browse Dialog..."
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         If OpenSRCSAFEINIDialog.ShowDialog = Windows.Forms.DialogResult.OK Then

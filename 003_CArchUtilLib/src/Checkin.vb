@@ -21,11 +21,11 @@ Module Checkin
         ' If the first open fails, it is retried once with a new VSSDatabase object. A second
         ' failure is not caught here and ends Checkin_Main with an exception.
         Try
-            oDB.Open((sDirectory & "SRCSAFE.INI"), gsSourceSafeUserName, gsSourceSafeUserPassword)
+            oDB.Open(sDirectory & "SRCSAFE.INI", gsSourceSafeUserName, gsSourceSafeUserPassword)
         Catch ex As Exception
             oDB = Nothing
             oDB = New SourceSafeTypeLib.VSSDatabase
-            oDB.Open((sDirectory & "SRCSAFE.INI"), gsSourceSafeUserName, gsSourceSafeUserPassword)
+            oDB.Open(sDirectory & "SRCSAFE.INI", gsSourceSafeUserName, gsSourceSafeUserPassword)
         End Try
 
         ' open appropriate project

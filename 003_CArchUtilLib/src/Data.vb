@@ -217,15 +217,15 @@ Module Data
 			If CheckInLevel = 3 Then
 				sDBName = VSSItem.Parent.Parent.Name
 			ElseIf CheckInLevel = 2 And sType = "Project" Then '$/Server/Database
-				sDBName = CStr(VSSItem.Parent.Name)
+				sDBName = VSSItem.Parent.Name
 			End If
 
 
 		Catch gex As Exception
 			If giExecutionMode = 0 Then
-				MessageBox.Show("(LogChangeToTable) General Error while logging " & CheckInAction & " action of " & CStr(VSSItem.Spec) & vbCrLf & gex.Message & vbCrLf & gex.StackTrace, "Pat Sample's DDL Archive Utility")
+				MessageBox.Show("(LogChangeToTable) General Error while logging " & CheckInAction & " action of " & VSSItem.Spec & vbCrLf & gex.Message & vbCrLf & gex.StackTrace, "Pat Sample's DDL Archive Utility")
 			End If
-			ArchiveLogEvent("(LogChangeToTable) General Error while logging " & CheckInAction & " action of " & CStr(VSSItem.Spec) & vbCrLf & gex.Message & vbCrLf & gex.StackTrace)
+			ArchiveLogEvent("(LogChangeToTable) General Error while logging " & CheckInAction & " action of " & VSSItem.Spec & vbCrLf & gex.Message & vbCrLf & gex.StackTrace)
 		End Try
 
 		' Only SqlException is caught here, so a missing Parent or a connection string error
@@ -284,12 +284,12 @@ Module Data
 			sqlParam.Size = 50
 			sqlComm.Parameters.Add(sqlParam)
 
-			sqlComm.Parameters("@SQLServerName").Value = CStr(gsSelectedSQLServer)
-			sqlComm.Parameters("@DatabaseName").Value = CStr(sDBName)
-			sqlComm.Parameters("@VSSItem").Value = CStr(VSSItem.Name)
-			sqlComm.Parameters("@VSSParent").Value = CStr(VSSItem.Parent.Spec)
-			sqlComm.Parameters("@VSSItemType").Value = CStr(sType)
-			sqlComm.Parameters("@ChangeAction").Value = CStr(CheckInAction)
+			sqlComm.Parameters("@SQLServerName").Value = gsSelectedSQLServer
+			sqlComm.Parameters("@DatabaseName").Value = sDBName
+			sqlComm.Parameters("@VSSItem").Value = VSSItem.Name
+			sqlComm.Parameters("@VSSParent").Value = VSSItem.Parent.Spec
+			sqlComm.Parameters("@VSSItemType").Value = sType
+			sqlComm.Parameters("@ChangeAction").Value = CheckInAction
 
 			sqlComm.ExecuteNonQuery()
 
@@ -299,9 +299,9 @@ Module Data
 
 		Catch sex As SqlException
 			If giExecutionMode = 0 Then
-				MessageBox.Show("(LogChangeToTable) SQL Error while logging " & CheckInAction & " action of " & CStr(VSSItem.Spec) & vbCrLf & CStr(sex.Number) & " " & sex.Message, "Pat Sample's DDL Archive Utility")
+				MessageBox.Show("(LogChangeToTable) SQL Error while logging " & CheckInAction & " action of " & VSSItem.Spec & vbCrLf & CStr(sex.Number) & " " & sex.Message, "Pat Sample's DDL Archive Utility")
 			End If
-			ArchiveLogEvent("(LogChangeToTable) SQL Error while logging " & CheckInAction & " action of " & CStr(VSSItem.Spec) & vbCrLf & CStr(sex.Number) & " " & sex.Message)
+			ArchiveLogEvent("(LogChangeToTable) SQL Error while logging " & CheckInAction & " action of " & VSSItem.Spec & vbCrLf & CStr(sex.Number) & " " & sex.Message)
 
 		Finally
 			sqlConn.Close()

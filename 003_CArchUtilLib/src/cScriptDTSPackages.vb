@@ -447,7 +447,7 @@ Friend Class cScriptDTSPackages
     ''' assignments are not reproduced.
     ''' </summary>
     Public Sub ScriptDynamicPropertiesTaskAssignments(ByRef oDTSTask As DTS.Task, ByRef strPackageName As String, ByRef strTaskName As String, ByRef iIndent As Short)
-        Dim oTask As New DTSCustTasks.DynamicPropertiesTask
+        Dim oTask As DTSCustTasks.DynamicPropertiesTask
 
         Try
             oTask = oDTSTask.CustomTask
@@ -524,7 +524,7 @@ Friend Class cScriptDTSPackages
                     Scriptout("")
                 End If
 
-                Scriptout("" & strTaskName & ".Transformations.Add oTransformation", 1)
+                Scriptout(strTaskName & ".Transformations.Add oTransformation", 1)
                 Scriptout("set oTransformation = Nothing", 1)
                 Scriptout("")
                 oTransformation = Nothing
@@ -542,7 +542,7 @@ Friend Class cScriptDTSPackages
                     For Each oProperty In oLookup.Properties
                         ScriptProperty(oProperty, "oLookup", strPackageName, 1)
                     Next oProperty
-                    Scriptout("" & strTaskName & ".Lookups.Add oLookup", 1)
+                    Scriptout(strTaskName & ".Lookups.Add oLookup", 1)
                     Scriptout("Set oLookup = Nothing", 1)
                     Scriptout("")
                 Next oLookup
@@ -602,7 +602,7 @@ Friend Class cScriptDTSPackages
                     Scriptout("")
                 End If
 
-                Scriptout("" & strTaskName & ".Transformations.Add oTransformation", 1)
+                Scriptout(strTaskName & ".Transformations.Add oTransformation", 1)
                 Scriptout("set oTransformation = Nothing", 1)
                 Scriptout("")
                 oTransformation = Nothing
@@ -626,7 +626,7 @@ Friend Class cScriptDTSPackages
                     For Each oProperty In oLookup.Properties
                         ScriptProperty(oProperty, "oLookup", strPackageName, 1)
                     Next oProperty
-                    Scriptout("" & strTaskName & ".Lookups.Add oLookup", 1)
+                    Scriptout(strTaskName & ".Lookups.Add oLookup", 1)
                     Scriptout("Set oLookup = Nothing", 1)
                     Scriptout("")
                 Next oLookup
@@ -641,9 +641,9 @@ Friend Class cScriptDTSPackages
                     ' as they are. PropertyID is used as the index.
                     If CStr(oOleDBProperty.Value) <> "" Then
                         If VarType(oOleDBProperty.Value) = VariantType.String Then
-                            ScriptStringValue("" & strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ")", oOleDBProperty.Value, strPackageName, 1)
+                            ScriptStringValue(strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ")", oOleDBProperty.Value, strPackageName, 1)
                         Else
-                            Scriptout("" & strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = " & oOleDBProperty.Value, 1)
+                            Scriptout(strTaskName & ".SourceCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = " & oOleDBProperty.Value, 1)
                         End If
                     End If
                 Next oOleDBProperty
@@ -656,9 +656,9 @@ Friend Class cScriptDTSPackages
                 For Each oOleDBProperty In oDDQTask.DestinationCommandProperties
                     If CStr(oOleDBProperty.Value) <> "" Then
                         If VarType(oOleDBProperty.Value) = VariantType.String Then
-                            ScriptStringValue("" & strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ")", oOleDBProperty.Value, strPackageName, 1)
+                            ScriptStringValue(strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ")", oOleDBProperty.Value, strPackageName, 1)
                         Else
-                            Scriptout("" & strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = " & oOleDBProperty.Value, 1)
+                            Scriptout(strTaskName & ".DestinationCommandProperties(" & CStr(oOleDBProperty.PropertyID) & ") = " & oOleDBProperty.Value, 1)
                         End If
                     End If
                 Next oOleDBProperty
@@ -688,7 +688,7 @@ Friend Class cScriptDTSPackages
                     For Each oProperty In oColumn.Properties
                         ScriptProperty(oProperty, "oColumn", strPackageName, 1)
                     Next
-                    Scriptout("" & strColumnsObjName & ".Add oColumn", 1)
+                    Scriptout(strColumnsObjName & ".Add oColumn", 1)
                     Scriptout("Set oColumn = Nothing", 1)
                     Scriptout("")
                 Next oColumn
@@ -907,13 +907,13 @@ Friend Class cScriptDTSPackages
     Public Function strReplaceSubString(ByRef strIn As String, ByRef strFind As String, ByRef strReplace As String) As String
         Dim nPtFnd As Integer
         Dim nPtr As Integer
-        Dim nLenFind As String
+        Dim nLenFind As Integer
         Dim nLenIn As Integer
 
         nLenFind = Len(strFind)
         nLenIn = Len(strIn)
 
-        If (nLenFind = 0) Or (nLenFind = 0) Then
+        If (nLenIn = 0) Or (nLenFind = 0) Then
             strReplaceSubString = strIn
             Exit Function
         End If
