@@ -11,11 +11,11 @@ Module ScriptSQL
   Private sWorkingFolder As String
 
   ''' <summary>
-  ''' Each Script* routine sets both values before use and casts them to the SQL-DMO enums at each
-  ''' Script call. Nothing relies on a value left by an earlier routine.
+  ''' Each Script* routine sets both values before use. Nothing relies on a value left by an earlier
+  ''' routine.
   ''' </summary>
-  Private iScriptType As Long
-  Private iScript2Type As Long
+  Private iScriptType As SQLDMO.SQLDMO_SCRIPT_TYPE
+  Private iScript2Type As SQLDMO.SQLDMO_SCRIPT2_TYPE
   Private strmTextWriter As IO.TextWriter
   ''' <summary>
   ''' Log indentation depth: each level adds 5 spaces to the lines written by ArchiveLogEvent.
@@ -158,7 +158,7 @@ Module ScriptSQL
     On Error GoTo TrapError
 
     iScriptType = SQLDMO.SQLDMO_SCRIPT_TYPE.SQLDMOScript_Default
-    iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+    iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
     ' Space rejects a negative count, so iLevel must be at least 1 here. At level 1 this gives 4
     ' spaces, one less than the 5 used by the object-type lines at the same level.
     ArchiveLogEvent(Space(5 * iLevel - 1) & "Database " & oDatabase.Name)
@@ -183,7 +183,7 @@ Module ScriptSQL
     strmTextWriter.WriteLine()
     ' The file path argument is left out so Script returns the text, which goes into the same
     ' file after the header lines.
-    strmTextWriter.Write(oDatabase.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+    strmTextWriter.Write(oDatabase.Script(iScriptType, , iScript2Type))
     strmTextWriter.Flush()
     strmTextWriter.Close()
     ScriptDB = True
@@ -200,7 +200,7 @@ TrapError:
     Dim oDataType As SQLDMO.UserDefinedDatatype2
 
     iScriptType = CType(135, SQLDMO.SQLDMO_SCRIPT_TYPE)
-    iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+    iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
     sWorkingFolder = gsWorkingFolderRoot & "\" & oDatabase.Name & "\DataTypes\"
     ArchiveLogEvent(Space(5 * iLevel) & "User Defined Datatypes")
 
@@ -229,7 +229,7 @@ TrapError:
         strmTextWriter.WriteLine()
         strmTextWriter.Write("GO")
         strmTextWriter.WriteLine()
-        strmTextWriter.Write(oDataType.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+        strmTextWriter.Write(oDataType.Script(iScriptType, , iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
 
@@ -274,7 +274,7 @@ TrapError:
         strmTextWriter.WriteLine()
         strmTextWriter.Write("GO")
         strmTextWriter.WriteLine()
-        strmTextWriter.Write(oDefault.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+        strmTextWriter.Write(oDefault.Script(iScriptType, , iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
 
@@ -324,7 +324,7 @@ TrapError:
           strmTextWriter.WriteLine()
           strmTextWriter.Write("GO")
           strmTextWriter.WriteLine()
-          strmTextWriter.Write(oFunction.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+          strmTextWriter.Write(oFunction.Script(iScriptType, , iScript2Type))
           strmTextWriter.Flush()
           strmTextWriter.Close()
         End If
@@ -372,7 +372,7 @@ TrapError:
           strmTextWriter.Write("GO")
           strmTextWriter.WriteLine()
           strmTextWriter.Write(oProcedure.Script _
-             (CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+             (iScriptType, , iScript2Type))
           strmTextWriter.Flush()
           strmTextWriter.Close()
         End If
@@ -390,7 +390,7 @@ TrapError:
   Public Function ScriptRoles() As Boolean
     On Error GoTo TrapError
     iScriptType = CType(5, SQLDMO.SQLDMO_SCRIPT_TYPE)
-    iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+    iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
     sWorkingFolder = gsWorkingFolderRoot & "\" & oDatabase.Name & "\Roles\"
     ArchiveLogEvent(Space(5 * iLevel) & "Roles")
 
@@ -450,7 +450,7 @@ TrapError:
               bWriteRoleScript = True
             End If
             oObjectPermissions = oDatabaseRole.ListObjectPermissions( _
-                   CType(63, SQLDMO.SQLDMO_PRIVILEGE_TYPE))
+                   SQLDMO.SQLDMO_PRIVILEGE_TYPE.SQLDMOPriv_AllObjectPrivs)
 
             If oObjectPermissions.Count > 0 Then
               bWriteRoleScript = True
@@ -477,7 +477,7 @@ TrapError:
             ' Fixed roles get no CREATE statement, only their sp_addrolemember lines.
             If oDatabaseRole.IsFixedRole = False Then
               strmTextWriter.Write(oDatabaseRole.Script _
-                   (CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+                   (iScriptType, , iScript2Type))
             End If
             If oDatabaseRole.Name <> "public" Then
               For i = 1 To oQueryResults.Rows
@@ -550,7 +550,7 @@ TrapError:
         strmTextWriter.WriteLine()
         strmTextWriter.Write("GO")
         strmTextWriter.WriteLine()
-        strmTextWriter.Write(oRule.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+        strmTextWriter.Write(oRule.Script(iScriptType, , iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
       Next
@@ -597,7 +597,7 @@ TrapError:
 
           ' Script2Type goes in the fourth argument position here and in the backup device call,
           ' but in the third position in every other Script call in this module.
-          strmTextWriter.Write(oTable.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+          strmTextWriter.Write(oTable.Script(iScriptType, , , iScript2Type))
           strmTextWriter.Flush()
           strmTextWriter.Close()
 
@@ -639,7 +639,7 @@ TrapError:
             ' The type values are set per trigger because this routine does not set them before
             ' its loops.
             iScriptType = CType(262149, SQLDMO.SQLDMO_SCRIPT_TYPE)
-            iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+            iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
             sFileName = sWorkingFolder & GoodFileName(oTrigger.Name) & ".TRG"
             strmTextWriter = IO.File.CreateText(sFileName)
             strmTextWriter.WriteLine("-- Trigger: " & oTrigger.Name)
@@ -651,7 +651,7 @@ TrapError:
             strmTextWriter.WriteLine("use " & .Name)
             strmTextWriter.WriteLine()
             strmTextWriter.WriteLine("GO")
-            strmTextWriter.Write(oTrigger.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+            strmTextWriter.Write(oTrigger.Script(iScriptType, , iScript2Type))
             strmTextWriter.Flush()
             strmTextWriter.Close()
           End If
@@ -672,7 +672,7 @@ TrapError:
                        Not Left(oTrigger.Name, 5) = "sp_MS" Then
                 mActivityDetail.WriteActivityDetail(oTrigger.Name)
                 iScriptType = CType(262149, SQLDMO.SQLDMO_SCRIPT_TYPE)
-                iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+                iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
                 sFileName = sWorkingFolder & GoodFileName(oTrigger.Name) & ".TRG"
                 strmTextWriter = IO.File.CreateText(sFileName)
                 strmTextWriter.WriteLine("-- Trigger: " & oTrigger.Name)
@@ -685,7 +685,7 @@ TrapError:
                 strmTextWriter.WriteLine()
                 strmTextWriter.WriteLine("GO")
                 strmTextWriter.WriteLine()
-                strmTextWriter.Write(oTrigger.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+                strmTextWriter.Write(oTrigger.Script(iScriptType, , iScript2Type))
                 strmTextWriter.Flush()
                 strmTextWriter.Close()
               End If
@@ -740,10 +740,10 @@ TrapError:
         ' use the shared value.
         If oUser.Name <> "dbo" Then
           strmTextWriter.Write(oUser.Script _
-              (CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+              (iScriptType, , iScript2Type))
         Else
           strmTextWriter.Write(oUser.Script _
-                     (CType(38, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+                     (CType(38, SQLDMO.SQLDMO_SCRIPT_TYPE), , iScript2Type))
 
         End If
         strmTextWriter.Flush()
@@ -796,7 +796,7 @@ TrapError:
           strmTextWriter.Write("GO")
           strmTextWriter.WriteLine()
           strmTextWriter.Write(oView2.Script _
-              (CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+              (iScriptType, , iScript2Type))
           strmTextWriter.Flush()
           strmTextWriter.Close()
         End If
@@ -817,7 +817,7 @@ TrapError:
     Dim oAlert As SQLDMO.Alert
     ' for right now script everything
     iScriptType = SQLDMO.SQLDMO_SCRIPT_TYPE.SQLDMOScript_Default
-    iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+    iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
     ArchiveLogEvent(Space(5 * iLevel) & "AgentAlerts")
 
     mActivityDetail.WriteActivityLevel("Agent Alerts")
@@ -836,7 +836,7 @@ TrapError:
         End If
         strmTextWriter.WriteLine("-- " & gsLicensedCompany)
         strmTextWriter.WriteLine()
-        strmTextWriter.Write(oAlert.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+        strmTextWriter.Write(oAlert.Script(iScriptType, , iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
       Next
@@ -858,7 +858,7 @@ TrapError:
 
     ' for right now script everything
     iScriptType = SQLDMO.SQLDMO_SCRIPT_TYPE.SQLDMOScript_Default
-    iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+    iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
     ArchiveLogEvent(Space(5 * iLevel) & "BackupDevices")
 
     mActivityDetail.WriteActivityLevel("Backup Devices")
@@ -878,8 +878,8 @@ TrapError:
         End If
         strmTextWriter.WriteLine("-- " & gsLicensedCompany)
         strmTextWriter.WriteLine()
-        strmTextWriter.Write(oBackupDevice.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , _
-            , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+        strmTextWriter.Write(oBackupDevice.Script(iScriptType, , _
+            , iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
       Next
@@ -919,8 +919,8 @@ TrapError:
         End If
         strmTextWriter.WriteLine("-- " & gsLicensedCompany)
         strmTextWriter.WriteLine()
-        strmTextWriter.Write(oJob.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , _
-            CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+        strmTextWriter.Write(oJob.Script(iScriptType, , _
+            iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
       Next
@@ -1185,13 +1185,13 @@ TrapError:
         End If
         strmTextWriter.WriteLine("-- " & gsLicensedCompany)
         strmTextWriter.WriteLine()
-        ' The sa login is scripted with type value 4 instead of iScriptType.
+        ' The sa login is scripted with SQLDMOScript_Default instead of iScriptType.
         If oSQLLogin.Name <> "sa" Then
-          strmTextWriter.Write(oSQLLogin.Script(CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , _
-              CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+          strmTextWriter.Write(oSQLLogin.Script(iScriptType, , _
+              iScript2Type))
         Else
-          strmTextWriter.Write(oSQLLogin.Script(CType(4, SQLDMO.SQLDMO_SCRIPT_TYPE), , _
-              CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+          strmTextWriter.Write(oSQLLogin.Script(SQLDMO.SQLDMO_SCRIPT_TYPE.SQLDMOScript_Default, , _
+              iScript2Type))
         End If
         strmTextWriter.Flush()
         strmTextWriter.Close()
@@ -1213,7 +1213,7 @@ TrapError:
     Dim oOperator As SQLDMO.Operator
     ' for right now script everything
     iScriptType = SQLDMO.SQLDMO_SCRIPT_TYPE.SQLDMOScript_Default
-    iScript2Type = CType(0, SQLDMO.SQLDMO_SCRIPT2_TYPE)
+    iScript2Type = SQLDMO.SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default
     ArchiveLogEvent(Space(5 * iLevel) & "AgentOperators")
     mActivityDetail.WriteActivityLevel("Agent Operators")
     mActivityDetail.WriteActivityDetail("")
@@ -1232,7 +1232,7 @@ TrapError:
         strmTextWriter.WriteLine("-- " & gsLicensedCompany)
         strmTextWriter.WriteLine()
         strmTextWriter.Write(oOperator.Script _
-            (CType(iScriptType, SQLDMO.SQLDMO_SCRIPT_TYPE), , CType(iScript2Type, SQLDMO.SQLDMO_SCRIPT2_TYPE)))
+            (iScriptType, , iScript2Type))
         strmTextWriter.Flush()
         strmTextWriter.Close()
       Next
