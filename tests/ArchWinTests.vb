@@ -55,7 +55,7 @@ Public Class ArchWinTests
     ' A user's click on a grid cell: the grid makes the cell current, then raises its Click.
     Private Sub ClickCell(ByVal oGrid As DataGrid, ByVal iRow As Integer, ByVal iColumn As Integer)
         oGrid.CurrentCell = New DataGridCell(iRow, iColumn)
-        Click(oGrid.Name & "_CurrentCellChanged")
+        Click(oGrid.Name & "_Click")
     End Sub
 
     Private Function DBRow(ByVal sDatabase As String) As Integer

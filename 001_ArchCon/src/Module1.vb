@@ -16,7 +16,7 @@ Module Module1
         Dim sTmp As String
         Dim aCmd As String()
 
-        Dim iParam As Short
+        Dim iExecutionMode As Short
         Dim sLogin As String
         Dim sPwd As String
         Dim sParam As String
@@ -51,7 +51,7 @@ Module Module1
                 blnTrusted = True
                 blnOK = True
 
-                iParam = 1
+                iExecutionMode = 1
 
                 For iCount = 1 To CShort(UBound(aCmd))
                     sParam = aCmd(iCount)
@@ -89,7 +89,7 @@ Module Module1
 
         Console.WriteLine("Archive in Progress")
         Try
-            mArchive.Archive_Main(iParam, sSrvr, blnTrusted, sLogin, sPwd)
+            mArchive.Archive_Main(iExecutionMode, sSrvr, blnTrusted, sLogin, sPwd)
             Console.WriteLine("Archive Complete")
         Catch ex As Exception
             WriteEventLogEntry(ex.Message, "Error")

@@ -25,7 +25,6 @@ Partial Public Class frmArchWin
     ''' again.
     ''' </summary>
     Dim bInstallingAdmin As Boolean = False
-    Dim iExecutionMode As Short = 1
     Friend Shared sShare As String
     Friend Shared sUserName As String
     Friend Shared sPassword As String
@@ -62,14 +61,14 @@ Partial Public Class frmArchWin
     Private Sub ListSQLServers()
         On Error Resume Next
         Dim i As Short
-        Dim ServerName As SQLDMO.NameList
+        Dim ServerNames As SQLDMO.NameList
         Dim sqlApp As SQLDMO.Application
         sqlApp = New SQLDMO.ApplicationClass
-        ServerName = sqlApp.ListAvailableSQLServers()
+        ServerNames = sqlApp.ListAvailableSQLServers()
         tbxSQLServer.Items.Clear()
 
-        For i = 1 To ServerName.Count
-            tbxSQLServer.Items.Add(ServerName.Item(i))
+        For i = 1 To ServerNames.Count
+            tbxSQLServer.Items.Add(ServerNames.Item(i))
         Next i
         On Error GoTo 0
     End Sub
@@ -79,7 +78,7 @@ Partial Public Class frmArchWin
     ''' failing batch does not stop the rest. The configuration is then loaded.
     ''' </summary>
     Private Sub DMOLoadScript()
-        Dim sync As New SQLDMO.SQLServer2Class
+        Dim oSQLServer As New SQLDMO.SQLServer2Class
         Dim sLoc As String
 
         Try
@@ -90,20 +89,20 @@ Partial Public Class frmArchWin
             script = Reader.ReadToEnd
             Reader.Close()
             If ckbxUseTrusted.Checked Then
-                sync.LoginSecure = True
-                sync.Connect(tbxSQLServer.Text)
+                oSQLServer.LoginSecure = True
+                oSQLServer.Connect(tbxSQLServer.Text)
             Else
-                sync.Connect(tbxSQLServer.Text, tbxSQLLoginName.Text, tbxSQLPassword.Text)
+                oSQLServer.Connect(tbxSQLServer.Text, tbxSQLLoginName.Text, tbxSQLPassword.Text)
             End If
-            sync.ExecuteImmediate(script, SQLDMO.SQLDMO_EXEC_TYPE.SQLDMOExec_ContinueOnError)
+            oSQLServer.ExecuteImmediate(script, SQLDMO.SQLDMO_EXEC_TYPE.SQLDMOExec_ContinueOnError)
             LoadCfg()
         Catch eException As System.SystemException
             MessageBox.Show(eException.Message + vbCrLf + "Run instArchUtil.sql in Query Analyzer to troubleshoot and correct this error" + vbCrLf + _
                 "See the Installation Help Topic for additional details.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             ' Runs whether or not Connect succeeded.
-            sync.DisConnect()
-            sync = Nothing
+            oSQLServer.DisConnect()
+            oSQLServer = Nothing
         End Try
 
     End Sub
@@ -503,11 +502,11 @@ Partial Public Class frmArchWin
 
         mArchive = New CArchUtilLib.CArchive
         SetArchiveInProgress()
-        Dim iServer As Short = 0
+        Dim iExecutionMode As Short = 0
         Dim blnStatus As Boolean = True
 
         Try
-            mArchive.Archive_Main(iServer, tbxSQLServer.Text, ckbxUseTrusted.Checked, tbxSQLLoginName.Text, tbxSQLPassword.Text)
+            mArchive.Archive_Main(iExecutionMode, tbxSQLServer.Text, ckbxUseTrusted.Checked, tbxSQLLoginName.Text, tbxSQLPassword.Text)
         Catch eException As Exception
             ' The log path depends on the trailing backslash added on save, e.g. "C:\Work\" +
             ' "SRV1" + "\Archive.log" gives "C:\Work\SRV1\Archive.log".
@@ -614,7 +613,7 @@ Partial Public Class frmArchWin
     ''' Clicking a bool cell flips its value. Clicking the database name column makes Not fail, and
     ''' that error is ignored here.
     ''' </summary>
-    Private Sub grdDBConfig_CurrentCellChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grdDBConfig.Click
+    Private Sub grdDBConfig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grdDBConfig.Click
         Try
             Me.grdDBConfig.Item(Me.grdDBConfig.CurrentCell) = Not Me.grdDBConfig.Item(Me.grdDBConfig.CurrentCell)
             ' Under Mono the bool column's edit still holds the value from before the flip; ending
@@ -626,7 +625,7 @@ Partial Public Class frmArchWin
         End Try
     End Sub
 
-    Private Sub grdSrvConfig_CurrentCellChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grdSrvConfig.Click
+    Private Sub grdSrvConfig_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grdSrvConfig.Click
         Try
             Me.grdSrvConfig.Item(Me.grdSrvConfig.CurrentCell) = Not Me.grdSrvConfig.Item(Me.grdSrvConfig.CurrentCell)
             Me.grdSrvConfig.EndEdit(DataGridTableSrvConfig.GridColumnStyles(Me.grdSrvConfig.CurrentCell.ColumnNumber), Me.grdSrvConfig.CurrentCell.RowNumber, True)
@@ -739,22 +738,22 @@ Partial Public Class frmArchWin
         Dim myWebRequest As WebRequest
         Dim myWebResponse As WebResponse = Nothing
         Dim strVersion As String
-        Dim byte128() As Char
+        Dim charBuffer() As Char
         Dim myResponseStream As Stream
         Dim enc As Encoding
         Dim readStream As StreamReader
-        Dim bytesRead As Integer
+        Dim charsRead As Integer
         Try
             myWebRequest = WebRequest.Create("http://updates.example/latest.htm")
             myWebResponse = myWebRequest.GetResponse()
             myResponseStream = myWebResponse.GetResponseStream()
             enc = System.Text.Encoding.GetEncoding("utf-8")
             readStream = New StreamReader(myResponseStream, enc)
-            byte128 = New Char(256) {}
+            charBuffer = New Char(256) {}
             ' Only one Read call is made, so at most 256 characters of the response are used as
             ' the version text.
-            bytesRead = readStream.Read(byte128, 0, 256)
-            strVersion = New String(byte128, 0, bytesRead)
+            charsRead = readStream.Read(charBuffer, 0, 256)
+            strVersion = New String(charBuffer, 0, charsRead)
             If strVersion = Application.ProductVersion Then
                 MessageBox.Show("You are currently running version the lastest version.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else

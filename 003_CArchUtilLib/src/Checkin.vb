@@ -674,7 +674,7 @@ ErrorHandler:
 								Return bFlag
 							End If
 						End If
-					Catch oExcinfoCurrent As System.Data.DeletedRowInaccessibleException
+					Catch ex As System.Data.DeletedRowInaccessibleException
 					End Try
 				Next drDB
 			End If
@@ -687,16 +687,16 @@ ErrorHandler:
 	''' "trX.sql". Subprojects are not changed.
 	''' </summary>
 	Public Function RenameTriggers(ByVal oProject As SourceSafeTypeLib.VSSItem) As Boolean
-		Dim oItem_Renamed As SourceSafeTypeLib.VSSItem
+		Dim oItem As SourceSafeTypeLib.VSSItem
 		
 		On Error GoTo ErrorHandler
 		If oProject.Name = "Triggers" Then
-			For	Each oItem_Renamed In oProject.Items(False)
-				If oItem_Renamed.Type = 1 And Mid(oItem_Renamed.Name, 1, 4) = "dbo." Then
-					Log.ArchiveLogEvent("(RenameTriggers) SourceSafe file " & oItem_Renamed.Name & " renamed to " & Mid(oItem_Renamed.Name, 5))
-					oItem_Renamed.Name = Mid(oItem_Renamed.Name, 5)
+			For	Each oItem In oProject.Items(False)
+				If oItem.Type = 1 And Mid(oItem.Name, 1, 4) = "dbo." Then
+					Log.ArchiveLogEvent("(RenameTriggers) SourceSafe file " & oItem.Name & " renamed to " & Mid(oItem.Name, 5))
+					oItem.Name = Mid(oItem.Name, 5)
 				End If
-			Next oItem_Renamed
+			Next oItem
 		End If
 		RenameTriggers = True
 		On Error GoTo 0
@@ -732,7 +732,7 @@ ErrorHandler:
                                 bFlag = drDB("IncludeDBScript")
                                 Return bFlag
                             End If
-                        Catch oExcinfoCurrent As System.Data.DeletedRowInaccessibleException
+                        Catch ex As System.Data.DeletedRowInaccessibleException
                         End Try
                     Next drDB
 				End If

@@ -153,28 +153,28 @@ Module Data
 	' ************************************************************************************************
     Friend Function SaveConfigToXMLFile() As Boolean
 
-        Dim gfilInput As FileStream
+        Dim filOutput As FileStream
 
         Try
 
             SaveConfigToXMLFile = False
             ' gsWorkingFolderRoot has no trailing backslash and is set by LoadConfig, so
             ' LoadConfig must have run first.
-            Dim gsFullFileName As String = gsWorkingFolderRoot & "\Archive.xml"
+            Dim sFullFileName As String = gsWorkingFolderRoot & "\Archive.xml"
 
 
             'turn off read-only file attribute if it is set
-            If File.Exists(gsFullFileName) Then _
-                 File.SetAttributes(gsFullFileName, FileAttributes.Normal)
+            If File.Exists(sFullFileName) Then _
+                 File.SetAttributes(sFullFileName, FileAttributes.Normal)
 
             'open the file - kindof unnecessary as the WriteXML method opens it
-            gfilInput = File.Open(gsFullFileName, FileMode.Create)
+            filOutput = File.Open(sFullFileName, FileMode.Create)
             ' FileMode.Create truncates an existing file. WriteXml writes the data without an
             ' inline schema.
-            dsArchUtil.WriteXml(gfilInput)
+            dsArchUtil.WriteXml(filOutput)
 
-            gfilInput.Flush()
-            gfilInput.Close()
+            filOutput.Flush()
+            filOutput.Close()
 
             SaveConfigToXMLFile = True
 
@@ -183,7 +183,7 @@ Module Data
                 MessageBox.Show("(SaveConfigToXMLFile) General Error: " & mex.Message, "Pat Sample's DDL Archive Utility")
             End If
             ArchiveLogEvent("(SaveConfigToXMLFile) General Error: " & mex.Message & vbCrLf & mex.StackTrace)
-            If Not gfilInput Is Nothing Then gfilInput.Close()
+            If Not filOutput Is Nothing Then filOutput.Close()
         End Try
 
     End Function
