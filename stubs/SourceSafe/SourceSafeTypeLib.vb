@@ -82,28 +82,28 @@ Namespace SourceSafeTypeLib
 
     Public Class VSSItem
         Private ReadOnly mDB As VSSDatabase
-        Friend ReadOnly X As XElement
+        Friend ReadOnly mElement As XElement
 
         Friend Sub New(ByVal oDB As VSSDatabase, ByVal oNode As XElement)
             mDB = oDB
-            X = oNode
+            mElement = oNode
         End Sub
 
         Public Property Name() As String
             Get
-                Return CStr(X.Attribute("Name"))
+                Return CStr(mElement.Attribute("Name"))
             End Get
             Set(ByVal value As String)
-                X.SetAttributeValue("Name", value)
+                mElement.SetAttributeValue("Name", value)
                 AddVersion("Renamed to " & value, Nothing, Nothing)
             End Set
         End Property
 
         Public ReadOnly Property Spec() As String
             Get
-                If X.Parent Is Nothing Then Return "$/"
+                If mElement.Parent Is Nothing Then Return "$/"
                 Dim oNames As New List(Of String)
-                Dim oNode As XElement = X
+                Dim oNode As XElement = mElement
                 While oNode.Parent IsNot Nothing
                     oNames.Insert(0, CStr(oNode.Attribute("Name")))
                     oNode = oNode.Parent
@@ -114,23 +114,23 @@ Namespace SourceSafeTypeLib
 
         Public ReadOnly Property Type() As Integer
             Get
-                Return If(X.Name.LocalName = "File", 1, 0)
+                Return If(mElement.Name.LocalName = "File", 1, 0)
             End Get
         End Property
 
         Public ReadOnly Property Parent() As VSSItem
             Get
-                If X.Parent Is Nothing Then Return Nothing
-                Return New VSSItem(mDB, X.Parent)
+                If mElement.Parent Is Nothing Then Return Nothing
+                Return New VSSItem(mDB, mElement.Parent)
             End Get
         End Property
 
         Public Property Deleted() As Boolean
             Get
-                Return VSSDatabase.IsDeleted(X)
+                Return VSSDatabase.IsDeleted(mElement)
             End Get
             Set(ByVal value As Boolean)
-                X.SetAttributeValue("Deleted", If(value, "true", Nothing))
+                mElement.SetAttributeValue("Deleted", If(value, "true", Nothing))
                 AddVersion(If(value, "Deleted", "Recovered"), Nothing, Nothing)
             End Set
         End Property
@@ -138,7 +138,7 @@ Namespace SourceSafeTypeLib
         ' 0 not checked out, 1 checked out by another user, 2 checked out by this user.
         Public ReadOnly Property IsCheckedOut() As Integer
             Get
-                Dim sUser As String = CStr(X.Attribute("CheckedOutBy"))
+                Dim sUser As String = CStr(mElement.Attribute("CheckedOutBy"))
                 If String.IsNullOrEmpty(sUser) Then Return 0
                 Return If(String.Equals(sUser, mDB.msUser, StringComparison.OrdinalIgnoreCase), 2, 1)
             End Get
@@ -146,31 +146,31 @@ Namespace SourceSafeTypeLib
 
         Public ReadOnly Property Items(Optional ByVal IncludeDeleted As Boolean = False) As IEnumerable
             Get
-                Return X.Elements().Where(Function(e) (e.Name.LocalName = "Project" OrElse e.Name.LocalName = "File") AndAlso (IncludeDeleted OrElse Not VSSDatabase.IsDeleted(e))).Select(Function(e) New VSSItem(mDB, e)).ToList()
+                Return mElement.Elements().Where(Function(e) (e.Name.LocalName = "Project" OrElse e.Name.LocalName = "File") AndAlso (IncludeDeleted OrElse Not VSSDatabase.IsDeleted(e))).Select(Function(e) New VSSItem(mDB, e)).ToList()
             End Get
         End Property
 
         Public ReadOnly Property Versions(Optional ByVal iFlags As Integer = 0) As IEnumerable
             Get
-                Return X.Elements("Version").Reverse().Select(Function(v) New VSSVersion(v)).ToList()
+                Return mElement.Elements("Version").Reverse().Select(Function(v) New VSSVersion(v)).ToList()
             End Get
         End Property
 
         Private Function Latest() As XElement
-            Return X.Elements("Version").LastOrDefault(Function(v) v.Attribute("Text") IsNot Nothing)
+            Return mElement.Elements("Version").LastOrDefault(Function(v) v.Attribute("Text") IsNot Nothing)
         End Function
 
         Private Sub AddVersion(ByVal sAction As String, ByVal sComment As String, ByVal sText As String)
-            Dim oVersion As New XElement("Version", New XAttribute("Number", X.Elements("Version").Count() + 1), _
+            Dim oVersion As New XElement("Version", New XAttribute("Number", mElement.Elements("Version").Count() + 1), _
                 New XAttribute("Date", DateTime.Now.ToString("o")), New XAttribute("User", If(mDB.msUser, "")), New XAttribute("Action", sAction))
             If sComment IsNot Nothing Then oVersion.Add(New XAttribute("Comment", sComment))
             If sText IsNot Nothing Then oVersion.Add(New XAttribute("Text", sText))
-            X.Add(oVersion)
+            mElement.Add(oVersion)
             mDB.Save()
         End Sub
 
         Private Function Child(ByVal sName As String) As IEnumerable(Of XElement)
-            Return X.Elements().Where(Function(e) (e.Name.LocalName = "Project" OrElse e.Name.LocalName = "File") AndAlso String.Equals(CStr(e.Attribute("Name")), sName, StringComparison.OrdinalIgnoreCase))
+            Return mElement.Elements().Where(Function(e) (e.Name.LocalName = "Project" OrElse e.Name.LocalName = "File") AndAlso String.Equals(CStr(e.Attribute("Name")), sName, StringComparison.OrdinalIgnoreCase))
         End Function
 
         Private Sub CheckNew(ByVal sName As String)
@@ -182,7 +182,7 @@ Namespace SourceSafeTypeLib
         Private Function NewItem(ByVal sKind As String, ByVal sName As String, ByVal sAction As String, ByVal sComment As String, ByVal sText As String) As VSSItem
             CheckNew(sName)
             Dim oNode As New XElement(sKind, New XAttribute("Name", sName))
-            X.Add(oNode)
+            mElement.Add(oNode)
             Dim oItem As New VSSItem(mDB, oNode)
             oItem.AddVersion(sAction, sComment, sText)
             Return oItem
@@ -199,7 +199,7 @@ Namespace SourceSafeTypeLib
 
         Public Sub Checkout(Optional ByVal Comment As String = "", Optional ByVal Local As String = "", Optional ByVal iFlags As Integer = 0)
             If IsCheckedOut <> 0 Then Throw New COMException("File " & Name & " is already checked out", -2147166415)
-            X.SetAttributeValue("CheckedOutBy", If(mDB.msUser, ""))
+            mElement.SetAttributeValue("CheckedOutBy", If(mDB.msUser, ""))
             If Type = 1 AndAlso (iFlags And VSSFlags.VSSFLAG_GETNO) = 0 AndAlso Latest() IsNot Nothing Then
                 File.WriteAllText(Local, CStr(Latest().Attribute("Text")))
             End If
@@ -208,7 +208,7 @@ Namespace SourceSafeTypeLib
 
         Public Sub Checkin(Optional ByVal Comment As String = "", Optional ByVal Local As String = "", Optional ByVal iFlags As Integer = 0)
             If Type = 1 AndAlso IsCheckedOut <> 2 Then Throw New COMException("File " & Name & " is not checked out", -2147166420)
-            X.SetAttributeValue("CheckedOutBy", Nothing)
+            mElement.SetAttributeValue("CheckedOutBy", Nothing)
             Dim sText As String = Nothing
             If Type = 1 AndAlso File.Exists(Local) Then sText = File.ReadAllText(Local)
             AddVersion("Checked in", Comment, sText)
@@ -221,19 +221,19 @@ Namespace SourceSafeTypeLib
         End Function
 
         Public Sub Label(Optional ByVal sLabel As String = "", Optional ByVal Comment As String = "")
-            X.Add(New XElement("Label", New XAttribute("Label", sLabel), New XAttribute("Comment", Comment), New XAttribute("Date", DateTime.Now.ToString("o"))))
+            mElement.Add(New XElement("Label", New XAttribute("Label", sLabel), New XAttribute("Comment", Comment), New XAttribute("Date", DateTime.Now.ToString("o"))))
             mDB.Save()
         End Sub
     End Class
 
     Public Class VSSVersion
-        Private ReadOnly X As XElement
+        Private ReadOnly mElement As XElement
         Friend Sub New(ByVal oNode As XElement)
-            X = oNode
+            mElement = oNode
         End Sub
         Public ReadOnly Property [Date]() As Date
             Get
-                Return DateTime.Parse(CStr(X.Attribute("Date")), Nothing, Globalization.DateTimeStyles.RoundtripKind)
+                Return DateTime.Parse(CStr(mElement.Attribute("Date")), Nothing, Globalization.DateTimeStyles.RoundtripKind)
             End Get
         End Property
     End Class

@@ -9,18 +9,18 @@ Imports SqlServerStandIn
 Namespace DTS
 
     Public Class DtsObject
-        Protected Friend ReadOnly X As XElement
+        Protected Friend ReadOnly mElement As XElement
 
         Friend Sub New(ByVal oElement As XElement)
-            X = oElement
+            mElement = oElement
         End Sub
 
-        Protected Function A(ByVal sName As String) As String
-            Return If(CStr(X.Attribute(sName)), "")
+        Protected Function AttributeValue(ByVal sName As String) As String
+            Return If(CStr(mElement.Attribute(sName)), "")
         End Function
 
         Protected Function Children(Of T As DtsObject)(ByVal sElement As String) As DtsCollection(Of T)
-            Return Children(Of T)(X, sElement)
+            Return Children(Of T)(mElement, sElement)
         End Function
 
         Protected Shared Function Children(Of T As DtsObject)(ByVal oParent As XElement, ByVal sElement As String) As DtsCollection(Of T)
@@ -28,18 +28,18 @@ Namespace DTS
         End Function
 
         Protected Function ColumnsOf(ByVal sElement As String) As Columns
-            Return New Columns(X.Elements(sElement).Select(Function(e) New Column(e)))
+            Return New Columns(mElement.Elements(sElement).Select(Function(e) New Column(e)))
         End Function
 
         Public ReadOnly Property Name() As String
             Get
-                Return A("Name")
+                Return AttributeValue("Name")
             End Get
         End Property
 
         Public ReadOnly Property Properties() As Properties
             Get
-                Return New Properties(X.Elements("Property").Select(Function(e) New [Property](e)))
+                Return New Properties(mElement.Elements("Property").Select(Function(e) New [Property](e)))
             End Get
         End Property
     End Class
@@ -95,22 +95,22 @@ Namespace DTS
         End Sub
         Public ReadOnly Property Type() As Integer
             Get
-                Return If(A("Type") = "", VariantType.String, CInt(A("Type")))
+                Return If(AttributeValue("Type") = "", VariantType.String, CInt(AttributeValue("Type")))
             End Get
         End Property
         Public ReadOnly Property [Set]() As Boolean
             Get
-                Return A("Set") <> "false"
+                Return AttributeValue("Set") <> "false"
             End Get
         End Property
         Public ReadOnly Property Value() As Object
             Get
-                If X.Attribute("Value") Is Nothing Then Return Nothing
+                If mElement.Attribute("Value") Is Nothing Then Return Nothing
                 Select Case Type
-                    Case VariantType.Boolean : Return CBool(A("Value"))
-                    Case VariantType.Integer, VariantType.Short, VariantType.Long : Return CLng(A("Value"))
-                    Case VariantType.Date : Return CDate(A("Value"))
-                    Case Else : Return A("Value").Replace("\r", vbCr).Replace("\n", vbLf)
+                    Case VariantType.Boolean : Return CBool(AttributeValue("Value"))
+                    Case VariantType.Integer, VariantType.Short, VariantType.Long : Return CLng(AttributeValue("Value"))
+                    Case VariantType.Date : Return CDate(AttributeValue("Value"))
+                    Case Else : Return AttributeValue("Value").Replace("\r", vbCr).Replace("\n", vbLf)
                 End Select
             End Get
         End Property
@@ -125,7 +125,7 @@ Namespace DTS
         End Sub
         Public ReadOnly Property PropertyID() As Integer
             Get
-                Return CInt(A("PropertyID"))
+                Return CInt(AttributeValue("PropertyID"))
             End Get
         End Property
         Public ReadOnly Property Value() As Object
@@ -135,13 +135,13 @@ Namespace DTS
         End Property
         Private ReadOnly Property ValueProperty() As [Property]
             Get
-                Return New [Property](New XElement("Property", New XAttribute("Name", "Value"), X.Attribute("Value"), X.Attribute("Type")))
+                Return New [Property](New XElement("Property", New XAttribute("Name", "Value"), mElement.Attribute("Value"), mElement.Attribute("Type")))
             End Get
         End Property
         Public Shadows ReadOnly Property Properties() As Properties
             Get
                 Return New Properties(New [Property]() { _
-                    New [Property](New XElement("Property", New XAttribute("Name", "IsDefaultValue"), New XAttribute("Value", A("IsDefaultValue") = "true"), New XAttribute("Type", CInt(VariantType.Boolean)))), _
+                    New [Property](New XElement("Property", New XAttribute("Name", "IsDefaultValue"), New XAttribute("Value", AttributeValue("IsDefaultValue") = "true"), New XAttribute("Type", CInt(VariantType.Boolean)))), _
                     ValueProperty})
             End Get
         End Property
@@ -168,17 +168,17 @@ Namespace DTS
         End Sub
         Public ReadOnly Property ProviderID() As String
             Get
-                Return A("ProviderID")
+                Return AttributeValue("ProviderID")
             End Get
         End Property
         Public ReadOnly Property UserID() As String
             Get
-                Return A("UserID")
+                Return AttributeValue("UserID")
             End Get
         End Property
         Public ReadOnly Property UseTrustedConnection() As Boolean
             Get
-                Return A("UseTrustedConnection") = "true"
+                Return AttributeValue("UseTrustedConnection") = "true"
             End Get
         End Property
         Public ReadOnly Property ConnectionProperties() As DtsCollection(Of OleDBProperty2)
@@ -202,7 +202,7 @@ Namespace DTS
         End Sub
         Public ReadOnly Property StepName() As String
             Get
-                Return A("StepName")
+                Return AttributeValue("StepName")
             End Get
         End Property
     End Class
@@ -233,17 +233,17 @@ Namespace DTS
         End Sub
         Public ReadOnly Property CustomTaskID() As String
             Get
-                Return A("CustomTaskID")
+                Return AttributeValue("CustomTaskID")
             End Get
         End Property
         ' The task's own object, by its CustomTaskID.
         Public ReadOnly Property CustomTask() As Object
             Get
                 Dim sID As String = CustomTaskID.ToLowerInvariant()
-                If sID.Contains("datapump") Then Return New DataPumpTask2(X)
-                If sID.Contains("datadrivenquery") Then Return New DataDrivenQueryTask2(X)
-                If sID.Contains("dynamicproperties") Then Return New DTSCustTasks.DynamicPropertiesTask(X)
-                If sID.Contains("ftptask") Then Return New DTSCustTasks.DTSFTPTask(X)
+                If sID.Contains("datapump") Then Return New DataPumpTask2(mElement)
+                If sID.Contains("datadrivenquery") Then Return New DataDrivenQueryTask2(mElement)
+                If sID.Contains("dynamicproperties") Then Return New DTSCustTasks.DynamicPropertiesTask(mElement)
+                If sID.Contains("ftptask") Then Return New DTSCustTasks.DTSFTPTask(mElement)
                 Return Me
             End Get
         End Property
@@ -256,7 +256,7 @@ Namespace DTS
         End Sub
         Public ReadOnly Property Ordinal() As Integer
             Get
-                Return CInt(A("Ordinal"))
+                Return CInt(AttributeValue("Ordinal"))
             End Get
         End Property
     End Class
@@ -275,7 +275,7 @@ Namespace DTS
         End Sub
         Public ReadOnly Property TransformServerID() As String
             Get
-                Return A("TransformServerID")
+                Return AttributeValue("TransformServerID")
             End Get
         End Property
         Public ReadOnly Property SourceColumns() As Columns
@@ -290,7 +290,7 @@ Namespace DTS
         End Property
         Public ReadOnly Property TransformServerProperties() As Properties
             Get
-                Return New Properties(X.Elements("TransformServerProperty").Select(Function(e) New [Property](e)))
+                Return New Properties(mElement.Elements("TransformServerProperty").Select(Function(e) New [Property](e)))
             End Get
         End Property
     End Class
@@ -493,7 +493,7 @@ Namespace DTSCustTasks
         End Sub
         Public ReadOnly Property Description() As String
             Get
-                Return A("Description")
+                Return AttributeValue("Description")
             End Get
         End Property
     End Class

@@ -29,39 +29,39 @@ Namespace SQLDMO
     ' Any object of the server file: its members are the element's attributes, its definition
     ' the text of its <Script> child.
     Public Class DmoObject
-        Protected ReadOnly X As XElement
+        Protected ReadOnly mElement As XElement
 
         Friend Sub New(ByVal oElement As XElement)
-            X = oElement
+            mElement = oElement
         End Sub
 
-        Protected Function A(ByVal sName As String, Optional ByVal sDefault As String = "") As String
-            Dim oAttr As XAttribute = X.Attribute(sName)
+        Protected Function AttributeValue(ByVal sName As String, Optional ByVal sDefault As String = "") As String
+            Dim oAttr As XAttribute = mElement.Attribute(sName)
             If oAttr Is Nothing Then Return sDefault
             Return oAttr.Value
         End Function
 
         Protected Function Flag(ByVal sName As String) As Boolean
-            Return A(sName, "false").ToLowerInvariant() = "true" OrElse A(sName) = "1"
+            Return AttributeValue(sName, "false").ToLowerInvariant() = "true" OrElse AttributeValue(sName) = "1"
         End Function
 
         Protected Function List(Of T As DmoObject)(ByVal sElement As String) As DmoList(Of T)
-            Return New DmoList(Of T)(X.Elements(sElement).Select(Function(e) CType(Activator.CreateInstance(GetType(T), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, New Object() {e}, Nothing), T)))
+            Return New DmoList(Of T)(mElement.Elements(sElement).Select(Function(e) CType(Activator.CreateInstance(GetType(T), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, New Object() {e}, Nothing), T)))
         End Function
 
         Protected Function Members() As QueryResults2
-            Return New QueryResults2(New String() {"Member"}, X.Elements("Member").Select(Function(m) New String() {m.Value}))
+            Return New QueryResults2(New String() {"Member"}, mElement.Elements("Member").Select(Function(m) New String() {m.Value}))
         End Function
 
         Public ReadOnly Property Name() As String
             Get
-                Return A("Name")
+                Return AttributeValue("Name")
             End Get
         End Property
 
         Public ReadOnly Property Owner() As String
             Get
-                Return A("Owner", "dbo")
+                Return AttributeValue("Owner", "dbo")
             End Get
         End Property
 
@@ -72,7 +72,7 @@ Namespace SQLDMO
         End Property
 
         Public Function Script(Optional ByVal ScriptType As SQLDMO_SCRIPT_TYPE = SQLDMO_SCRIPT_TYPE.SQLDMOScript_Default, Optional ByVal ScriptFilePath As Object = Nothing, Optional ByVal Script2Type As SQLDMO_SCRIPT2_TYPE = SQLDMO_SCRIPT2_TYPE.SQLDMOScript2_Default) As String
-            Dim oScript As XElement = X.Element("Script")
+            Dim oScript As XElement = mElement.Element("Script")
             If oScript Is Nothing Then Return ""
             Return oScript.Value
         End Function
@@ -400,12 +400,12 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property Status() As Integer
             Get
-                Return CInt(A("Status", "0"))
+                Return CInt(AttributeValue("Status", "0"))
             End Get
         End Property
         Public ReadOnly Property DBOption() As DBOption
             Get
-                Return New DBOption(X)
+                Return New DBOption(mElement)
             End Get
         End Property
         Public ReadOnly Property Tables() As DmoList(Of Table2)
@@ -484,7 +484,7 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property CreateDate() As String
             Get
-                Return A("CreateDate")
+                Return AttributeValue("CreateDate")
             End Get
         End Property
         Public ReadOnly Property Triggers() As DmoList(Of Trigger)
@@ -607,22 +607,22 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property PrivilegeTypeName() As String
             Get
-                Return A("PrivilegeTypeName")
+                Return AttributeValue("PrivilegeTypeName")
             End Get
         End Property
         Public ReadOnly Property Grantee() As String
             Get
-                Return If(A("Grantee") = "", CStr(X.Parent.Attribute("Name")), A("Grantee"))
+                Return If(AttributeValue("Grantee") = "", CStr(mElement.Parent.Attribute("Name")), AttributeValue("Grantee"))
             End Get
         End Property
         Public ReadOnly Property ObjectOwner() As String
             Get
-                Return A("ObjectOwner", "dbo")
+                Return AttributeValue("ObjectOwner", "dbo")
             End Get
         End Property
         Public ReadOnly Property ObjectName() As String
             Get
-                Return A("ObjectName")
+                Return AttributeValue("ObjectName")
             End Get
         End Property
     End Class
@@ -704,52 +704,52 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property ProductName() As String
             Get
-                Return A("ProductName")
+                Return AttributeValue("ProductName")
             End Get
         End Property
         Public ReadOnly Property ProviderName() As String
             Get
-                Return A("ProviderName")
+                Return AttributeValue("ProviderName")
             End Get
         End Property
         Public ReadOnly Property DataSource() As String
             Get
-                Return A("DataSource")
+                Return AttributeValue("DataSource")
             End Get
         End Property
         Public ReadOnly Property Location() As String
             Get
-                Return A("Location")
+                Return AttributeValue("Location")
             End Get
         End Property
         Public ReadOnly Property ProviderString() As String
             Get
-                Return A("ProviderString")
+                Return AttributeValue("ProviderString")
             End Get
         End Property
         Public ReadOnly Property Catalog() As String
             Get
-                Return A("Catalog")
+                Return AttributeValue("Catalog")
             End Get
         End Property
         Public ReadOnly Property CollationName() As String
             Get
-                Return A("CollationName")
+                Return AttributeValue("CollationName")
             End Get
         End Property
         Public ReadOnly Property Options() As Integer
             Get
-                Return CInt(A("Options", "0"))
+                Return CInt(AttributeValue("Options", "0"))
             End Get
         End Property
         Public ReadOnly Property ConnectTimeout() As Integer
             Get
-                Return CInt(A("ConnectTimeout", "0"))
+                Return CInt(AttributeValue("ConnectTimeout", "0"))
             End Get
         End Property
         Public ReadOnly Property QueryTimeout() As Integer
             Get
-                Return CInt(A("QueryTimeout", "0"))
+                Return CInt(AttributeValue("QueryTimeout", "0"))
             End Get
         End Property
         Public ReadOnly Property LinkedServerLogins() As DmoList(Of LinkedServerLogin)
@@ -766,7 +766,7 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property LocalLogin() As String
             Get
-                Return A("LocalLogin")
+                Return AttributeValue("LocalLogin")
             End Get
         End Property
         Public ReadOnly Property Impersonate() As Boolean
@@ -776,7 +776,7 @@ Namespace SQLDMO
         End Property
         Public ReadOnly Property RemoteUser() As String
             Get
-                Return A("RemoteUser")
+                Return AttributeValue("RemoteUser")
             End Get
         End Property
     End Class
@@ -788,12 +788,12 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property Value() As String
             Get
-                Return A("Value")
+                Return AttributeValue("Value")
             End Get
         End Property
         Public ReadOnly Property Type() As Integer
             Get
-                Return CInt(A("Type", "8"))
+                Return CInt(AttributeValue("Type", "8"))
             End Get
         End Property
     End Class
@@ -808,7 +808,7 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property Parameters() As NameList
             Get
-                Return New NameList(X.Elements("Parameter").Select(Function(p) p.Value))
+                Return New NameList(mElement.Elements("Parameter").Select(Function(p) p.Value))
             End Get
         End Property
         Public ReadOnly Property ConfigValues() As DmoList(Of ConfigValue)
@@ -825,12 +825,12 @@ Namespace SQLDMO
         End Sub
         Public ReadOnly Property RunningValue() As Integer
             Get
-                Return CInt(A("RunningValue", "0"))
+                Return CInt(AttributeValue("RunningValue", "0"))
             End Get
         End Property
         Public ReadOnly Property CurrentValue() As Integer
             Get
-                Return CInt(A("CurrentValue", A("RunningValue", "0")))
+                Return CInt(AttributeValue("CurrentValue", AttributeValue("RunningValue", "0")))
             End Get
         End Property
         Public ReadOnly Property DynamicReconfigure() As Boolean
