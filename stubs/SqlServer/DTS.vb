@@ -485,9 +485,6 @@ Namespace DTSCustTasks
 
     Public Class DynamicPropertiesTask
         Inherits DTS.DtsObject
-        Public Sub New()
-            MyBase.New(New XElement("Task"))
-        End Sub
         Friend Sub New(ByVal oElement As XElement)
             MyBase.New(oElement)
         End Sub
