@@ -16,7 +16,6 @@ Namespace SQLDMO
         SQLDMOScript2_Default = 0
     End Enum
 
-    ' The code passes its numbers through CType; an Enum needs one member.
     Public Enum SQLDMO_PRIVILEGE_TYPE
         SQLDMOPriv_AllObjectPrivs = 63
     End Enum
